@@ -315,7 +315,7 @@ Friend Class AutoCompleteDropDown
 
                             Me.IsVisible = True
                             If Me.m_TextBox.IsHandleCreated Then
-                                Dim result As Boolean = NativeMethods.SetCueBanner(Me.m_TextBox.Handle, StringTable.GetString(106), New IntPtr(1))
+                                Dim result As Boolean = NativeMethods.SetProp(Me.m_TextBox.Handle, ResourceStrings.ReadString(106), New IntPtr(1))
                             End If
                         End If
                     End If
@@ -438,7 +438,7 @@ Friend Class AutoCompleteDropDown
                     Next
 
                 Case AutoCompleteSource.RecentlyUsedList
-                    Dim values As String() = GetRegistryEntries(StringTable.GetString(251))
+                    Dim values As String() = GetRegistryEntries(ResourceStrings.ReadString(251))
                     For Each value As String In values
                         If IsMatch(value, searchText) Then
                             TextBoxAutoCompleteList.Add(value)
@@ -729,7 +729,7 @@ Friend Class AutoCompleteDropDown
 
                 If Not Me.m_TextBox Is Nothing Then
                     If Me.m_TextBox.IsHandleCreated Then
-                        NativeMethods.SetWindowText(Me.m_TextBox.Handle, StringTable.GetString(106))
+                        NativeMethods.RemoveProp(Me.m_TextBox.Handle, ResourceStrings.ReadString(106))
                     End If
 
                     Dim parentForm As Form = Me.m_TextBox.FindForm()
@@ -774,7 +774,7 @@ Friend Class AutoCompleteDropDown
 
         If Not Me.m_TextBox Is Nothing Then
             If Me.m_TextBox.IsHandleCreated Then
-                NativeMethods.SetWindowText(Me.m_TextBox.Handle, StringTable.GetString(106))
+                NativeMethods.RemoveProp(Me.m_TextBox.Handle, ResourceStrings.ReadString(106))
             End If
             ' Setting the WithEvents field to Nothing detaches every text box handler in this
             ' class.
