@@ -10,16 +10,16 @@ Partial Public Class NetResize
 
   'Recursive functions which add a control and its children to a list or remove them from it
     Private Sub CollectResizableControls(ByVal oControlList As List(Of Control), ByVal oControl As Control, ByVal enumCommand As ExcludedResizeEnum)
-        ' Only ercDefault adds the control, but children are visited for every command, so an
-        ' excluded parent does not exclude its children. The Contains check keeps the list free of
+        ' Only erAll adds the control itself; its children are always added, so erChildren
+        ' leaves the control out and takes its children. The Contains check keeps the list free of
         ' duplicates.
-        If enumCommand = ExcludedResizeEnum.ercDefault Then
+        If enumCommand = ExcludedResizeEnum.erAll Then
             If Not oControlList.Contains(oControl) Then oControlList.Add(oControl)
         End If
         If HasResizableChildren(oControl) Then
             Dim oChild As Control = Nothing
             For Each oChild In oControl.Controls
-                CollectResizableControls(oControlList, oChild, enumCommand)
+                CollectResizableControls(oControlList, oChild, ExcludedResizeEnum.erAll)
             Next
         End If
     End Sub
@@ -55,7 +55,7 @@ Partial Public Class NetResize
                         .ResumeLayout(False)
                         .PerformLayout()
                     End With
-                    SaveFormState(True, False)
+                    SaveFormState(True, True)
                 Else
                     SaveFormState(True, bReset)
                 End If

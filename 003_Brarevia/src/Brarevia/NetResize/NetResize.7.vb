@@ -7,12 +7,6 @@ Partial Public Class NetResize
 
 #Region "Method"
 
-    ''' <summary>
-    ''' Backing delegate for the focus-change event. RaiseControlChangeFocus invokes it with this
-    ''' component as sender.
-    ''' </summary>
-    Private _controlChangeFocusHandler As ControlChangeFocusEventHandler
-
     'the controls and their anchor information
 
     'the settings by control name
@@ -271,7 +265,7 @@ Partial Public Class NetResize
     ''' call cannot leave a null delegate to invoke.
     ''' </summary>
     Friend Sub RaiseControlChangeFocus(ByVal ctrl As Control)
-        Dim handler As ControlChangeFocusEventHandler = _controlChangeFocusHandler
+        Dim handler As ControlChangeFocusEventHandler = ControlChangeFocusEvent
         If handler IsNot Nothing Then
             handler.Invoke(Me, New ControlChangedFocusEventArgs(ctrl))
         End If
