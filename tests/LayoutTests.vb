@@ -217,11 +217,11 @@ Public Class LayoutTests
             Pump()
             Dim composited As Boolean = False
             AddHandler f.NetResize1.BeforeFormResizing,
-                Sub(s, e) composited = (App.AutoComplete.NativeMethods.GetWindowLong(f.Panel1.Handle, -20).ToInt32() And WS_EX_COMPOSITED) <> 0
+                Sub(s, e) composited = (NativeMethods.GetWindowLong(f.Panel1.Handle, -20).ToInt32() And WS_EX_COMPOSITED) <> 0
 
             f.ClientSize = New Size(800, 600)
             Assert.True(composited)
-            Assert.Equal(0, App.AutoComplete.NativeMethods.GetWindowLong(f.Panel1.Handle, -20).ToInt32() And WS_EX_COMPOSITED)
+            Assert.Equal(0, NativeMethods.GetWindowLong(f.Panel1.Handle, -20).ToInt32() And WS_EX_COMPOSITED)
             Assert.Equal(New Rectangle(80, 60, 160, 48), f.Button1.Bounds)
 
             f.NetResize1.ResizeMode = NetResize.ResizeModeEnum.rmStandard
