@@ -5,6 +5,17 @@
 Public MustInherit Class FormTest
     Implements IDisposable
 
+    Private ReadOnly _errors As New List(Of Exception)
+    Private ReadOnly _onError As Threading.ThreadExceptionEventHandler = Sub(s, e) _errors.Add(e.Exception)
+
+    ''' <summary>
+    ''' An exception thrown in an event handler of a form is caught by the message loop and handed
+    ''' to Application.ThreadException: it is recorded and fails the test.
+    ''' </summary>
+    Protected Sub New()
+        AddHandler Application.ThreadException, _onError
+    End Sub
+
     Protected Shared Sub Pump()
         For i As Integer = 1 To 5
             Application.DoEvents()
@@ -29,6 +40,8 @@ Public MustInherit Class FormTest
         For Each oForm As Form In Application.OpenForms.Cast(Of Form)().ToList()
             oForm.Dispose()
         Next
+        RemoveHandler Application.ThreadException, _onError
+        Assert.Empty(_errors)
     End Sub
 
 End Class
