@@ -39,9 +39,12 @@ Public Class FontTests
             f.NetResize1.DPIDesignValue = f.NetResize1.DPIDesignValue * 2
             Assert.Equal(factor * 2, f.NetResize1.DPIFontFactor)
             Assert.Equal(8.25F * factor * 2, f.Button1.Font.Size)
+            ' The text box in the panel keeps its own original, not the font it inherits.
+            Assert.Equal(8.25F * factor * 2, f.TextBox1.Font.Size)
 
             f.NetResize1.DPIAutoResize = False
             Assert.Equal(8.25F, f.Button1.Font.Size)
+            Assert.Equal(8.25F, f.TextBox1.Font.Size)
         End Using
     End Sub
 
