@@ -106,7 +106,7 @@ Friend NotInheritable Class NativeMethods
     End Function
 
     Friend Shared Function RoundToInt(value As Single) As Integer
-        Return CInt(Math.Round(value))
+        Return CInt(value)
     End Function
 
     ''' <summary>

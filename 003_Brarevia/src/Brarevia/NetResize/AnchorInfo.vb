@@ -130,7 +130,7 @@ Friend Class AnchorInfo
     ''' </summary>
     Public ReadOnly Property LockPosition As Boolean
         Get
-            Return Not ResizeControlWidth AndAlso Not ResizeControlHeight
+            Return Not ResizeControl
         End Get
     End Property
 
