@@ -2,9 +2,9 @@ Public Class SuggestionPopupTests
     Inherits FormTest
 
     ''' <summary>
-    ''' Adds a multiline box with completion to a shown host form and types text into it.
+    ''' Adds a multiline box with completion to a shown form and types text into it.
     ''' </summary>
-    Private Shared Function TypeInto(f As HostForm, entries As String(), text As String) As TextBox
+    Private Shared Function TypeInto(f As Form, entries As String(), text As String) As TextBox
         Dim box As New TextBox() With {.Name = "Completing", .Multiline = True, .Bounds = New Rectangle(10, 150, 150, 40),
                                        .AutoCompleteMode = AutoCompleteMode.Suggest, .AutoCompleteSource = AutoCompleteSource.CustomSource}
         box.AutoCompleteCustomSource.AddRange(entries)
@@ -17,6 +17,28 @@ Public Class SuggestionPopupTests
         Pump()
         Return box
     End Function
+
+    ''' <summary>
+    ''' Hands the popup the message a window gets when another application takes activation.
+    ''' </summary>
+    Private Shared Sub ActivateAnotherApplication(popup As Form)
+        Const WM_ACTIVATEAPP As Integer = &H1C
+        popup.GetType().GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(popup, New Object() {Message.Create(popup.Handle, WM_ACTIVATEAPP, IntPtr.Zero, IntPtr.Zero)})
+    End Sub
+
+    ''' <summary>
+    ''' Once another application has taken activation, the list is closed: Return goes to the box,
+    ''' and the next key opens the list again.
+    ''' </summary>
+    Private Shared Sub AssertClosedByAnotherApplication(popup As Form, box As TextBox)
+        ActivateAnotherApplication(popup)
+        Assert.False(popup.Visible)
+        Dim enter As New KeyEventArgs(Keys.Return)
+        Raise(box, "OnKeyDown", enter)
+        Assert.False(enter.SuppressKeyPress)
+        Raise(box, "OnKeyUp", New KeyEventArgs(Keys.A))
+        Assert.True(popup.Visible)
+    End Sub
 
     <Fact>
     Public Sub TypingListsTheMatchingEntries()
@@ -67,6 +89,28 @@ Public Class SuggestionPopupTests
             Raise(box, "OnKeyDown", enter)
             Assert.True(enter.SuppressKeyPress)
             Assert.False(popup.Visible)
+
+            box.Text = "a"
+            Raise(box, "OnKeyUp", New KeyEventArgs(Keys.A))
+            AssertClosedByAnotherApplication(popup, box)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DropDownOfTheSecondPartTakesTheChosenEntry()
+        Using f As New Form()
+            Dim box As TextBox = TypeInto(f, {"apple", "apricot", "banana"}, "ap")
+            Dim dropDown As New AutoCompleteUi.AutoCompleteDropDown(box)
+            Raise(box, "OnKeyUp", New KeyEventArgs(Keys.A))
+            Assert.Equal({"apple", "apricot"}, dropDown.Suggestions.Items.Cast(Of String)())
+
+            Raise(box, "OnKeyDown", New KeyEventArgs(Keys.Down))
+            Raise(box, "OnKeyDown", New KeyEventArgs(Keys.Return))
+            Assert.False(dropDown.Visible)
+            Assert.Equal("apricot", box.Text)
+
+            Raise(box, "OnKeyUp", New KeyEventArgs(Keys.A))
+            AssertClosedByAnotherApplication(dropDown, box)
         End Using
     End Sub
 

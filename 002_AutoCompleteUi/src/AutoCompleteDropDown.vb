@@ -204,9 +204,9 @@ Friend Class AutoCompleteDropDown
 
     Private Sub m_TextBox_TextChanged(ByVal sender As Object, ByVal e As EventArgs) Handles m_TextBox.TextChanged
         If Me.IsVisible AndAlso Not Me.IsClosed Then
-            ' Clearing the text hides the list.
+            ' Clearing the text closes the list.
             If Me.m_TextBox Is Nothing OrElse Me.m_TextBox.Text.Length = 0 Then
-                Me.Hide()
+                CloseUp(False)
             End If
         End If
     End Sub
@@ -222,7 +222,7 @@ Friend Class AutoCompleteDropDown
     ''' <summary>
     ''' The list stays drawn as active while it is showing. When the frame is told to paint inactive
     ''' (WParam 0), a repaint as active is posted back. When another application takes activation
-    ''' (WM_ACTIVATEAPP with WParam 0), the list is hidden.
+    ''' (WM_ACTIVATEAPP with WParam 0), the list is closed up without taking the focus back.
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As Message)
         MyBase.WndProc(m)
@@ -235,7 +235,7 @@ Friend Class AutoCompleteDropDown
             ElseIf m.Msg = WM_ACTIVATEAPP Then
                 If m.WParam.Equals(IntPtr.Zero) Then
                     If Not Me.IsClosed Then
-                        Me.Hide()
+                        CloseUp(False)
                     End If
                 End If
             End If
@@ -570,9 +570,9 @@ Friend Class AutoCompleteDropDown
         Dim result As String() = New String() {}
         Dim bitMask As Integer = GetLogicalDrives()
 
-        ' Only bits 0 to 20 are checked, so only the letters A to U can be returned. For example,
-        ' mask 12 (binary 1100) gives {"C", "D"}.
-        For i As Integer = 0 To 20
+        ' Bits 0 to 25 stand for the letters A to Z. For example, mask 12 (binary 1100) gives
+        ' {"C", "D"}.
+        For i As Integer = 0 To 25
             If (2 ^ i And bitMask) = 2 ^ i Then
                 mask += 1
                 ReDim Preserve result(mask)
@@ -642,10 +642,10 @@ Friend Class AutoCompleteDropDown
         ' Left must be set before GetDropDownWidth, which limits the width using Me.Left.
         Me.Width = GetDropDownWidth(screenRect)
 
-        ' The list goes below the text box when there is more room below than the box's top
-        ' coordinate, or when at least three rows fit below. Otherwise it goes above, with its
-        ' height cut at the screen top.
-        If screenRect.Bottom - boundsCalc.Bottom > boundsCalc.Top OrElse dropHeight >= CalcBorderedHeight(3) Then
+        ' The list goes below the text box when there is more room below than above it, or when
+        ' at least three rows fit below. Otherwise it goes above, with its height cut at the
+        ' screen top.
+        If screenRect.Bottom - boundsCalc.Bottom > boundsCalc.Top - screenRect.Top OrElse dropHeight >= CalcBorderedHeight(3) Then
             ' show drop down BELOW text box (this is default)
             Me.Top = boundsCalc.Top + boundsCalc.Height
             Me.Height = dropHeight

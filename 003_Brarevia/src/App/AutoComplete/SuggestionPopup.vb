@@ -219,8 +219,8 @@ Friend Class SuggestionPopup
     Private Sub m_TextBox_TextChanged(sender As Object, e As EventArgs) Handles m_TextBox.TextChanged
         If m_bFormActive AndAlso Not m_bInClosing Then
             If (m_TextBox Is Nothing) OrElse (m_TextBox.Text.Length = 0) Then
-                ' Only hides the form. m_bFormActive stays True.
-                Me.Hide()
+                ' Emptying the box closes the list without refocusing it.
+                HideDropDown(False)
             End If
         End If
 
@@ -236,9 +236,8 @@ Friend Class SuggestionPopup
     ''' <summary>
     ''' Runs the base handler first, then acts only while the list is shown. When the popup is told
     ''' to draw its frame as inactive (wParam 0), a message is posted to redraw it as active. When
-    ''' this application loses activation (WM_ACTIVATEAPP with wParam 0), the popup is only hidden.
-    ''' HideDropDown is not called, so m_bFormActive stays True and the parent-form handlers and the
-    ''' text box marker stay in place.
+    ''' this application loses activation (WM_ACTIVATEAPP with wParam 0), the list is closed with
+    ''' HideDropDown, without refocusing the text box.
     ''' </summary>
     Protected Overrides Sub WndProc(ByRef m As Message)
         MyBase.WndProc(m)
@@ -251,7 +250,7 @@ Friend Class SuggestionPopup
             ElseIf (m.Msg = WM_ACTIVATEAPP) Then
                 If (m.WParam.Equals(IntPtr.Zero)) Then
                     If Not (m_bInClosing) Then
-                        Me.Hide()
+                        HideDropDown(False)
                     End If
                 End If
             End If
@@ -568,7 +567,7 @@ Friend Class SuggestionPopup
         Dim DriveNumDec As Integer = GetLogicalDrives()
         'Convert drive Number to Drive Letter
         Dim cnt As Integer = -1
-        For index As Integer = 0 To 20
+        For index As Integer = 0 To 25
             If ((2 ^ index) And DriveNumDec) = (2 ^ index) Then
                 cnt += 1
                 ReDim Preserve Array(cnt)
@@ -633,10 +632,10 @@ Friend Class SuggestionPopup
         Me.Left = TextBoxBounds.Left
         Me.Width = GetListBoxWidth(WorkingArea)
 
-        ' The list opens below when the space under the box is larger than the box's top
-        ' coordinate, or when the clamped height still fits at least three items. Otherwise the
-        ' height is computed again against the screen top, and the list opens above the box.
-        If (WorkingArea.Bottom - TextBoxBounds.Bottom > TextBoxBounds.Top) OrElse iHeight >= ListItemsHeight(3) Then
+        ' The list opens below when the space under the box is larger than the space above it,
+        ' or when the clamped height still fits at least three items. Otherwise the height is
+        ' computed again against the screen top, and the list opens above the box.
+        If (WorkingArea.Bottom - TextBoxBounds.Bottom > TextBoxBounds.Top - WorkingArea.Top) OrElse iHeight >= ListItemsHeight(3) Then
             Me.Top = TextBoxBounds.Top + TextBoxBounds.Height
             Me.Height = iHeight
         Else
