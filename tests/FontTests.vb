@@ -25,10 +25,12 @@ Public Class FontTests
             f.Controls.AddRange(New Control() {tabs, plain, borderless})
 
             f.ClientSize = New Size(800, 450)
-            ' The width factor is rounded to a whole number for the tab width.
             Assert.Equal(New Size(120, 30), tabs.ItemSize)
             Assert.Equal(12.38F, plain.Font.Size)
             Assert.True(borderless.Font.Size < plain.Font.Size)
+            ' A fractional width factor scales the tab width as it is, not rounded.
+            f.ClientSize = New Size(600, 450)
+            Assert.Equal(New Size(90, 30), tabs.ItemSize)
         End Using
     End Sub
 

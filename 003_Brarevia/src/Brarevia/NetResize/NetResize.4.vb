@@ -125,7 +125,7 @@ Partial Public Class NetResize
 
                             If TypeOf ctl Is TabControl Then
                                 Dim tabs As TabControl = DirectCast(ctl, TabControl)
-                                Dim tabScaleX As Single = NativeMethods.RoundToInt(Math.Max(fontScale, widthScale))
+                                Dim tabScaleX As Single = Math.Max(fontScale, widthScale)
                                 Dim tabScaleY As Single = Math.Max(fontScale, heightScale)
                                 If tabs.SizeMode = TabSizeMode.Normal OrElse tabs.SizeMode = TabSizeMode.FillToRight Then
                                     ' Padding values are clamped at zero and packed as 16-bit
