@@ -224,6 +224,13 @@ Public Class LayoutTests
             Assert.Equal(0, NativeMethods.GetWindowLong(f.Panel1.Handle, -20).ToInt32() And WS_EX_COMPOSITED)
             Assert.Equal(New Rectangle(80, 60, 160, 48), f.Button1.Bounds)
 
+            ' A pass that is not enabled leaves the hosts composited; the next pass still takes
+            ' them back.
+            f.NetResize1.Enabled = False
+            f.ClientSize = New Size(600, 450)
+            f.NetResize1.Enabled = True
+            Assert.Equal(0, NativeMethods.GetWindowLong(f.Panel1.Handle, -20).ToInt32() And WS_EX_COMPOSITED)
+
             f.NetResize1.ResizeMode = NetResize.ResizeModeEnum.rmStandard
             f.ClientSize = New Size(400, 300)
             Assert.False(composited)

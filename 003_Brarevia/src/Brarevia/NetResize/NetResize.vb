@@ -246,9 +246,9 @@ Namespace Brarevia.NetResize
 				For Each oCtl As Control In oControl.Controls
 					If bCollectHosts Then
 						If oCtl.HasChildren Then
-							' Only children that host controls of their own and accept the
-							' composited style are recorded.
-							If Me.SetCompositedStyle(oCtl, True, True, False) Then
+							' Children that host controls of their own are made composited, and
+							' each with a window is recorded, also when it was composited before.
+							If Me.SetCompositedStyle(oCtl, True, True, False) OrElse oCtl.IsHandleCreated Then
 								Me._extenderControls.Add(oCtl)
 							End If
 						End If
