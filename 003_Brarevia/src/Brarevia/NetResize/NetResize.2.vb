@@ -267,8 +267,7 @@ Partial Public Class NetResize
 		If oResizeControl IsNot Nothing Then
 			Return oResizeControl.ResizeTextBoxMultiline
 		Else
-			' Without stored settings a TextBox reports False.
-			Return False
+			Return True
 		End If
 	End Function
 
