@@ -19,19 +19,12 @@ Public Class SuggestionPopupTests
     End Function
 
     ''' <summary>
-    ''' Hands the popup the message a window gets when another application takes activation.
-    ''' </summary>
-    Private Shared Sub ActivateAnotherApplication(popup As Form)
-        Const WM_ACTIVATEAPP As Integer = &H1C
-        popup.GetType().GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(popup, New Object() {Message.Create(popup.Handle, WM_ACTIVATEAPP, IntPtr.Zero, IntPtr.Zero)})
-    End Sub
-
-    ''' <summary>
-    ''' Once another application has taken activation, the list is closed: Return goes to the box,
-    ''' and the next key opens the list again.
+    ''' Hands the popup the message a window gets when another application takes activation. The
+    ''' list is then closed: Return goes to the box, and the next key opens the list again.
     ''' </summary>
     Private Shared Sub AssertClosedByAnotherApplication(popup As Form, box As TextBox)
-        ActivateAnotherApplication(popup)
+        Const WM_ACTIVATEAPP As Integer = &H1C
+        popup.GetType().GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).Invoke(popup, New Object() {Message.Create(popup.Handle, WM_ACTIVATEAPP, IntPtr.Zero, IntPtr.Zero)})
         Assert.False(popup.Visible)
         Dim enter As New KeyEventArgs(Keys.Return)
         Raise(box, "OnKeyDown", enter)
