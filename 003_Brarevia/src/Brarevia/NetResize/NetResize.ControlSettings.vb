@@ -195,8 +195,8 @@ Partial Public Class NetResize
     ''' on a null key.
     ''' </summary>
     Friend Function FindControlSettings(ByVal name As String) As ResizeOptions
-        If _extenderByName.ContainsKey(name) Then
-            Return _extenderByName(name)
+        If _settingsByTypeName.ContainsKey(name) Then
+            Return _settingsByTypeName(name)
         End If
         ' Each pass either returns or removes at least one segment, so the loop always ends.
         Do
@@ -206,26 +206,26 @@ Partial Public Class NetResize
             End If
             name = name.Substring(0, index)
             Dim key As String = name & ResourceStrings.ReadString(9292)
-            If _extenderByName.ContainsKey(key) Then
-                Return _extenderByName(key)
+            If _settingsByTypeName.ContainsKey(key) Then
+                Return _settingsByTypeName(key)
             End If
         Loop
     End Function
 
     ''' <summary>
     ''' An existing entry is updated in place instead of being added again, because Dictionary.Add
-    ''' throws on a duplicate key. _extenderByName must already exist before this is called.
+    ''' throws on a duplicate key. _settingsByTypeName must already exist before this is called.
     ''' </summary>
     Private Sub SetControlSettings(ByVal name As String, ByVal enabled As Boolean, ByVal visible As Boolean, ByVal resizable As Boolean, ByVal movable As Boolean)
-        If _extenderByName.ContainsKey(name) Then
-            Dim settings As ResizeOptions = _extenderByName(name)
+        If _settingsByTypeName.ContainsKey(name) Then
+            Dim settings As ResizeOptions = _settingsByTypeName(name)
             settings.Enabled = enabled
             settings.Visible = visible
             settings.Resizable = resizable
             settings.Movable = movable
             Return
         End If
-        _extenderByName.Add(name, New ResizeOptions(enabled, visible, resizable, movable))
+        _settingsByTypeName.Add(name, New ResizeOptions(enabled, visible, resizable, movable))
     End Sub
 
     ''' <summary>

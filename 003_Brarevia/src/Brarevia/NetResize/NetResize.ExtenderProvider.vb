@@ -76,10 +76,10 @@ Partial Public Class NetResize
 		' callers must treat Nothing as "keep the current font".
 		If oFont Is Nothing OrElse Not (sngSize > 0) Then Return Nothing
 
-		' The base scale is applied only while _autoScrollEnabled is set. Example: size 9 with a
+		' The base scale is applied only while _dpiAutoResize is set. Example: size 9 with a
 		' base scale of 1.2 gives 10.8, and without the flag it stays 9.
 		Dim sngNewFontSize As Single = sngSize * If(
-		 _autoScrollEnabled = True,
+		 _dpiAutoResize = True,
 		 _baseFontScale, 1)
 
 		' When the scaled size equals the current size, Nothing is returned and no font is created
@@ -190,11 +190,11 @@ Partial Public Class NetResize
 
 		' A negative scale leaves the factor as it is. Factors of 1 or less are never adjusted, so
 		' the scale percent only affects growth, not shrinking.
-		If _currentFontScale >= 0 Then
-			If _currentFontScale <> 100 AndAlso sngFactor > 1 Then
+		If _fontScalePercent >= 0 Then
+			If _fontScalePercent <> 100 AndAlso sngFactor > 1 Then
 				' Only the growth part of the factor is scaled. Example: factor 1.5 at 50 percent
 				' gives 1 + 0.5 * 50 / 100 = 1.25.
-				sngFactor = 1 + ((sngFactor - 1) * _currentFontScale / 100)
+				sngFactor = 1 + ((sngFactor - 1) * _fontScalePercent / 100)
 			End If
 		End If
 		' The result is rounded to two decimals. Example: 10 * 1.25 = 12.5, and 3 * 1.333 = 3.999
@@ -490,12 +490,12 @@ Partial Public Class NetResize
 			' The size is stored times 100 as an integer. Example: 8.25 is stored as 825.
 			oFont.Index = CInt(oFontSource.Size * 100)
 
-			iTotal = _childInfos.Length
+			iTotal = _fontProperties.Length
 
-			' The array grows by one slot per call. _childInfos must already be allocated for
+			' The array grows by one slot per call. _fontProperties must already be allocated for
 			' Length to work.
-			ReDim Preserve _childInfos(iTotal)
-			_childInfos(iTotal) = oFont
+			ReDim Preserve _fontProperties(iTotal)
+			_fontProperties(iTotal) = oFont
 
 		Finally
 
@@ -523,11 +523,11 @@ Partial Public Class NetResize
 		' CInt of Nothing gives 0, so a property that returns Nothing is recorded with Index 0.
 		oVertical.Index = CInt(GetPropertyValue(oControl, sPropertyName))
 
-		iTotal = _fontInfos.Length
+		iTotal = _heightProperties.Length
 
-		ReDim Preserve _fontInfos(iTotal)
-		' Height entries go to _fontInfos and width entries to _groupControlInfos.
-		_fontInfos(iTotal) = oVertical
+		ReDim Preserve _heightProperties(iTotal)
+		' Height entries go to _heightProperties and width entries to _widthProperties.
+		_heightProperties(iTotal) = oVertical
 
 	End Sub
 
@@ -546,10 +546,10 @@ Partial Public Class NetResize
 		oOrizontal.Name = sPropertyName
 		oOrizontal.Index = CInt(GetPropertyValue(oControl, sPropertyName))
 
-		iTotal = _groupControlInfos.Length
+		iTotal = _widthProperties.Length
 
-		ReDim Preserve _groupControlInfos(iTotal)
-		_groupControlInfos(iTotal) = oOrizontal
+		ReDim Preserve _widthProperties(iTotal)
+		_widthProperties(iTotal) = oOrizontal
 
 	End Sub
 
@@ -587,7 +587,7 @@ Partial Public Class NetResize
 	''' <param name="oControl">Control to attach.</param>
 	Friend Sub AttachControl(oControl As Control)
 
-		If _enabledState Then
+		If _isResizeActive Then
 			If _isConstructed AndAlso _clientRectangleSaved Then
 				Dim oSettings As AnchorInfo = GetOrAddSettings(oControl)
 				If HasResizableChildren(oControl) Then
@@ -604,15 +604,15 @@ Partial Public Class NetResize
 	''' <param name="oControl">Control to detach.</param>
 	Friend Sub DetachControl(oControl As Control)
 
-		If _enabledState Then
+		If _isResizeActive Then
 			' Children are unregistered before the control's own state is removed.
 			If HasResizableChildren(oControl) Then
 				UnregisterControls(oControl.Controls)
 			End If
 			RemoveControlState(oControl)
-			If _extenderControls IsNot Nothing Then
-				If _extenderControls.Contains(oControl) Then
-					_extenderControls.Remove(oControl)
+			If _compositedHosts IsNot Nothing Then
+				If _compositedHosts.Contains(oControl) Then
+					_compositedHosts.Remove(oControl)
 				End If
 			End If
 		End If
@@ -664,7 +664,7 @@ Partial Public Class NetResize
 					If sCompany.Length > 0 AndAlso sTitle.Length > 0 Then
 						' SaveSetting writes under the current user's Visual Basic program
 						' settings in the registry, the same place GetSetting reads from.
-						SaveSetting(sCompany, sTitle, ResourceStrings.ReadString(1318), _currentFontScale.ToString)
+						SaveSetting(sCompany, sTitle, ResourceStrings.ReadString(1318), _fontScalePercent.ToString)
 					End If
 				End With
 			End If
@@ -755,7 +755,7 @@ Partial Public Class NetResize
 			'Set the forms current opacity to the value stored in dblCounter
 			m_ParentForm.Opacity = dblCounter
 			'Pause the code for a moment to give the appearance of an animation effect
-			Thread.Sleep(_borderMargin)
+			Thread.Sleep(_fadeSpeed)
 		Next dblCounter
 
 		'Once the loop is completed, the form will be fully opaque and visible to the user
@@ -781,7 +781,7 @@ Partial Public Class NetResize
 			'Set the forms current opacity to the value stored in dblCounter
 			m_ParentForm.Opacity = dblCounter
 			'Pause the code for a moment to give the appearance of an animation effect
-			Thread.Sleep(_borderMargin)
+			Thread.Sleep(_fadeSpeed)
 		Next dblCounter
 
 		'Once the loop is completed, the form will be fully transparent and invisible to the user
@@ -803,14 +803,14 @@ Partial Public Class NetResize
 			' For a minimized form, position and size are left unchanged.
 			If .WindowState <> FormWindowState.Minimized Then
 
-				' The saved position is reapplied only while _isLoaded is False.
-				If Not _isLoaded Then
+				' The saved position is reapplied only while _restoreSizeOnly is False.
+				If Not _restoreSizeOnly Then
 					.Left = _savedLeft
 					.Top = _savedTop
 				End If
 
-				.Width = _originalHeight
-				.Height = _formWidth
+				.Width = _originalFormWidth
+				.Height = _originalFormHeight
 
 			End If
 

@@ -50,8 +50,8 @@ Namespace Brarevia.NetResize
                     ' This flag is read from an application-wide section, not the form's own
                     ' section. When it is nonzero, the saved position is skipped but the saved
                     ' size still applies.
-                    _isLoaded = Val(GetSetting(appName, ResourceStrings.ReadString(1442), ResourceStrings.ReadString(1455), CInt(_isLoaded).ToString())) <> 0
-                    If Not _isLoaded Then
+                    _restoreSizeOnly = Val(GetSetting(appName, ResourceStrings.ReadString(1442), ResourceStrings.ReadString(1455), CInt(_restoreSizeOnly).ToString())) <> 0
+                    If Not _restoreSizeOnly Then
                         Dim x As Integer = CInt(Val(GetSetting(appName, sectionName, ResourceStrings.ReadString(1486), .Left.ToString())))
                         Dim y As Integer = CInt(Val(GetSetting(appName, sectionName, ResourceStrings.ReadString(1515), .Top.ToString())))
                         ' The saved corner must lie inside the combined bounds, where Left is
@@ -138,7 +138,7 @@ Namespace Brarevia.NetResize
             ' left unsaved.
             If e.Cancel Then Exit Sub
             'Remember Form Location and State
-            If _isInitializing Then LayoutSave()
+            If _autoSaveLayout Then LayoutSave()
             'Remember Font sizes
             SaveFontScale()
             '
@@ -153,7 +153,7 @@ Namespace Brarevia.NetResize
         End Sub
 
         Private Sub OnParentKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles m_ParentForm.KeyDown
-            If Me._fontResizeEnabled Then
+            If Me._fontScaleDialogEnabled Then
                 ' KeyData includes the modifier keys, so the shortcut must match exactly.
                 If e.KeyData = _fontScaleShortcutKeys Then Me.FontScaleShowDialog()
             End If
@@ -163,7 +163,7 @@ Namespace Brarevia.NetResize
             If DesignMode Then Exit Sub
             _formLoaded = True
             'restore position and size from saved value in the application settings
-            If _isInitializing Then LayoutRestore()
+            If _autoSaveLayout Then LayoutRestore()
             LoadFontScale()
             'fade in effect
             If Me._fadeEnabled Then FormFadeIn()
@@ -181,7 +181,7 @@ Namespace Brarevia.NetResize
 
         Private Sub OnParentPaint(sender As Object, e As System.Windows.Forms.PaintEventArgs) Handles m_ParentForm.Paint
             If DesignMode Then Exit Sub
-            If _gradientBorder = True Then
+            If _gradientEnabled = True Then
                 Dim FormRectangle As Rectangle = New Rectangle(m_ParentForm.ClientRectangle.Location, m_ParentForm.ClientRectangle.Size)
                 'sicherheitsabfrage auf rechteck grösse
                 If FormRectangle.Width <= 0 OrElse FormRectangle.Height <= 0 Then Exit Sub
@@ -223,31 +223,30 @@ Namespace Brarevia.NetResize
             _parentContainer = Nothing
             m_ParentForm = Nothing
 
-            If _childInfos IsNot Nothing Then
-                _childInfos = Nothing
+            If _fontProperties IsNot Nothing Then
+                _fontProperties = Nothing
             End If
-            'all saved font settings
-            If _fontInfos IsNot Nothing Then
-                _fontInfos = Nothing
+            If _heightProperties IsNot Nothing Then
+                _heightProperties = Nothing
             End If
-            If _groupControlInfos IsNot Nothing Then
-                _groupControlInfos = Nothing
+            If _widthProperties IsNot Nothing Then
+                _widthProperties = Nothing
             End If
-            If _extenderControls IsNot Nothing Then
-                _extenderControls.Clear()
-                _extenderControls = Nothing
+            If _compositedHosts IsNot Nothing Then
+                _compositedHosts.Clear()
+                _compositedHosts = Nothing
             End If
-            If _childControls IsNot Nothing Then
-                _childControls.Clear()
-                _childControls = Nothing
+            If _excludedResizeControls IsNot Nothing Then
+                _excludedResizeControls.Clear()
+                _excludedResizeControls = Nothing
             End If
             If _excludedResizeFonts IsNot Nothing Then
                 _excludedResizeFonts.Clear()
                 _excludedResizeFonts = Nothing
             End If
-            If _extenderByName IsNot Nothing Then
-                _extenderByName.Clear()
-                _extenderByName = Nothing
+            If _settingsByTypeName IsNot Nothing Then
+                _settingsByTypeName.Clear()
+                _settingsByTypeName = Nothing
             End If
         End Sub
 
@@ -256,7 +255,7 @@ Namespace Brarevia.NetResize
             ' and the dictionary before its state is released.
             Dim info As AnchorInfo = FindSettings(ctrl)
             If info Is Nothing Then Exit Sub
-            If _childControls IsNot Nothing AndAlso _childControls.Contains(ctrl) Then _childControls.Remove(ctrl)
+            If _excludedResizeControls IsNot Nothing AndAlso _excludedResizeControls.Contains(ctrl) Then _excludedResizeControls.Remove(ctrl)
             If _excludedResizeFonts IsNot Nothing AndAlso _excludedResizeFonts.Contains(ctrl) Then _excludedResizeFonts.Remove(ctrl)
             _controlAnchors.Remove(ctrl)
             info.Release()
@@ -279,17 +278,17 @@ Namespace Brarevia.NetResize
                     Next
                     'delete all Entrys
                     _controlAnchors.Clear()
-                    If _extenderControls IsNot Nothing Then _extenderControls.Clear()
+                    If _compositedHosts IsNot Nothing Then _compositedHosts.Clear()
                 End If
             Else
                 _controlAnchors = New Dictionary(Of Control, AnchorInfo)
-                _extenderControls = New List(Of Control)
+                _compositedHosts = New List(Of Control)
             End If
             ' Only a full reset marks the form as not loaded, so the next Load restores the state
             ' again.
             If resetAll Then
                 'do this only if layout request is fully
-                _enabledState = False
+                _isResizeActive = False
                 _formLoaded = False
             End If
         End Sub

@@ -30,7 +30,7 @@ Partial Public Class NetResize
                 ' A refresh happens only at run time, with a form attached and resizing active. At
                 ' design time, or before start-up, the new value is just stored.
                 If Not DesignMode Then
-                    If m_ParentForm IsNot Nothing AndAlso _enabledState Then
+                    If m_ParentForm IsNot Nothing AndAlso _isResizeActive Then
                         Refresh()
                     End If
                 End If
@@ -43,11 +43,11 @@ Partial Public Class NetResize
     <Category("NetResize")>
     Public Property DPIAutoResize As Boolean
         Get
-            Return _autoScrollEnabled
+            Return _dpiAutoResize
         End Get
         Set(value As Boolean)
-            If value <> _autoScrollEnabled Then
-                _autoScrollEnabled = value
+            If value <> _dpiAutoResize Then
+                _dpiAutoResize = value
                 ' A full resize is forced so fonts are rescaled or restored at once when DPI
                 ' scaling is switched.
                 ResizeForm(True)
@@ -114,7 +114,7 @@ Partial Public Class NetResize
                 ' At design time only the flag changes. At run time the window property and a
                 ' refresh follow, but only while resizing is active.
                 If Not DesignMode Then
-                    If m_ParentForm IsNot Nothing AndAlso _enabledState Then
+                    If m_ParentForm IsNot Nothing AndAlso _isResizeActive Then
                         If m_ParentForm IsNot Nothing Then
                             If m_ParentForm.IsHandleCreated Then
                                 ' Keeps the form's window property in step with Enabled: 1 when
@@ -137,17 +137,17 @@ Partial Public Class NetResize
         Get
             ' True only when the control is in both exclusion lists. A control excluded from size
             ' alone or from font alone returns False here.
-            Return _childControls.Contains(oControl) And _excludedResizeFonts.Contains(oControl)
+            Return _excludedResizeControls.Contains(oControl) And _excludedResizeFonts.Contains(oControl)
         End Get
         Set(value As Boolean)
             ' Adding collects into both lists, using the Children option, while removing takes the
             ' control out of both. The single-list properties below touch only one list each.
             If value Then
-                CollectResizableControls(_childControls, oControl, Children)
+                CollectResizableControls(_excludedResizeControls, oControl, Children)
                 CollectResizableControls(_excludedResizeFonts, oControl, Children)
                 Return
             End If
-            RemoveControlsFromList(_childControls, oControl)
+            RemoveControlsFromList(_excludedResizeControls, oControl)
             RemoveControlsFromList(_excludedResizeFonts, oControl)
         End Set
     End Property
@@ -156,14 +156,14 @@ Partial Public Class NetResize
 
     Public Property ExcludedResizeCtrl(oControl As Control, Children As ExcludedResizeEnum) As Boolean
         Get
-            Return _childControls.Contains(oControl)
+            Return _excludedResizeControls.Contains(oControl)
         End Get
         Set(value As Boolean)
             If value Then
-                CollectResizableControls(_childControls, oControl, Children)
+                CollectResizableControls(_excludedResizeControls, oControl, Children)
                 Return
             End If
-            RemoveControlsFromList(_childControls, oControl)
+            RemoveControlsFromList(_excludedResizeControls, oControl)
         End Set
     End Property
 
@@ -190,10 +190,10 @@ Partial Public Class NetResize
     <DefaultValue(True)>
     Public Property FontScaleDialogEnabled As Boolean
         Get
-            Return _fontResizeEnabled
+            Return _fontScaleDialogEnabled
         End Get
         Set(value As Boolean)
-            _fontResizeEnabled = value
+            _fontScaleDialogEnabled = value
         End Set
     End Property
 
@@ -214,15 +214,15 @@ Partial Public Class NetResize
     <Description("Gets/Sets the percentage of scale to decrease calculated Font size during controls resizing. Default value is 100 (standard Font resize)")>
     Public Property FontScalePercent As Integer
         Get
-            Return _currentFontScale
+            Return _fontScalePercent
         End Get
         Set(value As Integer)
             ' Only 0 to 100 is accepted. Values outside that range are silently ignored and keep
             ' the old percent. For example, 150 or -1 leaves the current value unchanged, while 80
             ' stores 80 and refreshes the layout.
             If value >= 0 Then
-                If value <= 100 AndAlso _currentFontScale <> value Then
-                    _currentFontScale = value
+                If value <= 100 AndAlso _fontScalePercent <> value Then
+                    _fontScalePercent = value
                     Refresh()
                 End If
             End If
@@ -267,7 +267,7 @@ Partial Public Class NetResize
     <DefaultValue(15)>
     Public Property FormFadeSpeed As Integer
         Get
-            Return _borderMargin
+            Return _fadeSpeed
         End Get
         Set(value As Integer)
             ' Intervals below 1 ms are raised to 1, so 0 or -5 becomes 1 and the fade timer never
@@ -275,7 +275,7 @@ Partial Public Class NetResize
             If value < 1 Then
                 value = 1
             End If
-            _borderMargin = value
+            _fadeSpeed = value
         End Set
     End Property
 
@@ -284,11 +284,11 @@ Partial Public Class NetResize
     <DefaultValue(False)>
     Public Property GradientEnabled As Boolean
         Get
-            Return _gradientBorder
+            Return _gradientEnabled
         End Get
         Set(value As Boolean)
-            If _gradientBorder <> value Then
-                _gradientBorder = value
+            If _gradientEnabled <> value Then
+                _gradientEnabled = value
                 ' Invalidating repaints the form so the new gradient setting shows at once. With
                 ' no form attached the value is only stored.
                 If m_ParentForm IsNot Nothing Then
@@ -359,7 +359,7 @@ Partial Public Class NetResize
     ''' </summary>
     Friend ReadOnly Property IsResizeActive As Boolean
         Get
-            Return _enabledState
+            Return _isResizeActive
         End Get
     End Property
 
@@ -387,10 +387,10 @@ Partial Public Class NetResize
     <Category("NetResize")>
     Public Property LabelsAutoEllipse As Boolean
         Get
-            Return _isEnabled
+            Return _labelsAutoEllipse
         End Get
         Set(value As Boolean)
-            _isEnabled = value
+            _labelsAutoEllipse = value
         End Set
     End Property
 
@@ -477,7 +477,7 @@ Partial Public Class NetResize
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
     Public Property OriginalFormClientRectangle As Rectangle
         Get
-            Return _formClientBounds
+            Return _originalClientRectangle
         End Get
         Set(value As Rectangle)
             ' Any assignment re-captures the current form state and then resizes, so the form's
@@ -494,10 +494,10 @@ Partial Public Class NetResize
     <Browsable(False)>
     Public Property OriginalFormHeight As Integer
         Get
-            Return _formWidth
+            Return _originalFormHeight
         End Get
         Set(value As Integer)
-            _formWidth = value
+            _originalFormHeight = value
         End Set
     End Property
 
@@ -530,10 +530,10 @@ Partial Public Class NetResize
     <DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)>
     Public Property OriginalFormWidth As Integer
         Get
-            Return _originalHeight
+            Return _originalFormWidth
         End Get
         Set(value As Integer)
-            _originalHeight = value
+            _originalFormWidth = value
         End Set
     End Property
 
@@ -542,10 +542,10 @@ Partial Public Class NetResize
     <DefaultValue(False)>
     Public Property OriginalMinimumSize As Boolean
         Get
-            Return _isMaximized
+            Return _originalMinimumSize
         End Get
         Set(value As Boolean)
-            _isMaximized = value
+            _originalMinimumSize = value
         End Set
     End Property
 
@@ -611,14 +611,14 @@ Partial Public Class NetResize
     <Category("NetResize")>
     Public Property ResizeFont As Boolean
         Get
-            Return _fontCacheEnabled
+            Return _resizeFont
         End Get
         Set(value As Boolean)
-            If _fontCacheEnabled <> value Then
-                _fontCacheEnabled = value
+            If _resizeFont <> value Then
+                _resizeFont = value
                 ' A change triggers a refresh only at run time, with a form attached and resizing
                 ' active, so fonts are rescaled or restored immediately.
-                If Not DesignMode AndAlso m_ParentForm IsNot Nothing AndAlso _enabledState Then
+                If Not DesignMode AndAlso m_ParentForm IsNot Nothing AndAlso _isResizeActive Then
                     Refresh()
                 End If
             End If

@@ -66,7 +66,7 @@ Partial Public Class NetResize
                     ' vertical axis, Left and Right keeps the horizontal axis, and Fill keeps
                     ' neither.
                     If ctl.Dock = DockStyle.None Then
-                        If _childControls.Contains(ctl) OrElse info.LockPosition Then
+                        If _excludedResizeControls.Contains(ctl) OrElse info.LockPosition Then
                             ctrlResize = False
                         End If
                     ElseIf Not info.ResizeItems Then
@@ -83,14 +83,14 @@ Partial Public Class NetResize
                     ' The first matching rule wins. Keeping the vertical axis turns font scaling
                     ' off. DataGridView and ListView ignore ResizeFont and use the component-wide
                     ' switches instead.
-                    If Not _fontCacheEnabled Then
+                    If Not _resizeFont Then
                         fontResize = False
                     ElseIf keepY Then
                         fontResize = False
                     ElseIf _excludedResizeFonts.Contains(ctl) Then
                         fontResize = False
                     ElseIf TypeOf ctl Is DataGridView Then
-                        fontResize = _autoSizeForm
+                        fontResize = _dataGridViewAutoResize
                     ElseIf TypeOf ctl Is ListView Then
                         fontResize = _listViewAutoSizeEnabled
                     End If
@@ -155,7 +155,7 @@ Partial Public Class NetResize
                                     End If
                                     tabs.ItemSize = New Size(itemWidth, itemHeight)
                                 End If
-                            ElseIf TypeOf ctl Is DataGridView AndAlso _autoSizeForm Then
+                            ElseIf TypeOf ctl Is DataGridView AndAlso _dataGridViewAutoResize Then
                                 With DirectCast(ctl, DataGridView)
                                     ' Sizes are rounded to 2 decimals from the stored originals.
                                     ' For example, 9 * 1.3333 gives 12.
@@ -338,36 +338,36 @@ Partial Public Class NetResize
                     ' Setting the flag before the loops means every later control, in this call
                     ' and in recursive ones, skips this block. So the pass below runs only once
                     ' for each time the flag is false.
-                    If Not _isDesignMode Then
-                        _isDesignMode = True
-                        For index As Integer = 0 To _childInfos.Length - 1
+                    If Not _controlPropertiesScaled Then
+                        _controlPropertiesScaled = True
+                        For index As Integer = 0 To _fontProperties.Length - 1
                             ' Index holds the original font size times 100, so 950 means 9.5pt.
                             ' Entries with Index 0 are skipped.
-                            If _childInfos(index).Index <> 0 Then
-                                newFontSize = CSng(_childInfos(index).Index / 100.0)
+                            If _fontProperties(index).Index <> 0 Then
+                                newFontSize = CSng(_fontProperties(index).Index / 100.0)
                                 newFontSize = CSng(Math.Round(newFontSize * fontScale, 2))
-                                newFont = DirectCast(GetPropertyValue(_childInfos(index).Target, _childInfos(index).Name), Font)
-                                SetNestedObject(_childInfos(index).Target, _childInfos(index).Name, GetScaledFont(newFont, newFontSize))
+                                newFont = DirectCast(GetPropertyValue(_fontProperties(index).Target, _fontProperties(index).Name), Font)
+                                SetNestedObject(_fontProperties(index).Target, _fontProperties(index).Name, GetScaledFont(newFont, newFontSize))
                             End If
                         Next
                         If Not keepY Then
-                            For index As Integer = 0 To _fontInfos.Length - 1
-                                If _fontInfos(index).Index <> 0 Then
+                            For index As Integer = 0 To _heightProperties.Length - 1
+                                If _heightProperties(index).Index <> 0 Then
                                     ' Index here holds an original height in pixels and is scaled
                                     ' only when vertical scaling applies. CInt rounds halves to
                                     ' even.
-                                    newHeight = _fontInfos(index).Index
+                                    newHeight = _heightProperties(index).Index
                                     newHeight = CInt(newHeight * heightScale)
-                                    SetNestedValue(_fontInfos(index).Target, _fontInfos(index).Name, newHeight)
+                                    SetNestedValue(_heightProperties(index).Target, _heightProperties(index).Name, newHeight)
                                 End If
                             Next
                         End If
                         If Not keepX Then
-                            For index As Integer = 0 To _groupControlInfos.Length - 1
-                                If _groupControlInfos(index).Index <> 0 Then
-                                    newWidth = _groupControlInfos(index).Index
+                            For index As Integer = 0 To _widthProperties.Length - 1
+                                If _widthProperties(index).Index <> 0 Then
+                                    newWidth = _widthProperties(index).Index
                                     newWidth = CInt(newWidth * widthScale)
-                                    SetNestedValue(_groupControlInfos(index).Target, _groupControlInfos(index).Name, newWidth)
+                                    SetNestedValue(_widthProperties(index).Target, _widthProperties(index).Name, newWidth)
                                 End If
                             Next
                         End If

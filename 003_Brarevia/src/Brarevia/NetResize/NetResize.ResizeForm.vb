@@ -43,8 +43,8 @@ Partial Public Class NetResize
                 ' The first call switches off the form's own autoscaling, autosize and autoscroll
                 ' so only this component changes sizes, then takes a layout pass before saving the
                 ' state. Later calls only resave, and only when bReset is set.
-                If Not _enabledState Then
-                    _enabledState = True
+                If Not _isResizeActive Then
+                    _isResizeActive = True
                     'Reset variables which stores original width, height and layout
                     ResetControls(False, False)
                     With m_ParentForm
@@ -59,7 +59,7 @@ Partial Public Class NetResize
                 Else
                     SaveFormState(True, bReset)
                 End If
-                If _enabledState AndAlso _isConstructed Then
+                If _isResizeActive AndAlso _isConstructed Then
                     ' Controls are attached only after construction, when the state was saved
                     ' before or bSuspend asks for it, and only on a reset; bSuspend also marks the
                     ' state as saved.
@@ -90,32 +90,32 @@ Partial Public Class NetResize
                     bUseDoubleBuffer = (_resizeMode = ResizeModeEnum.rmAdvanced OrElse _resizeMode = ResizeModeEnum.rmExtended) AndAlso _formLoaded AndAlso _
                                        Not m_ParentForm.InvokeRequired AndAlso m_ParentForm.IsHandleCreated AndAlso m_ParentForm.Visible
                     'Get original form size on first resize
-                    If _formBounds.IsEmpty Then
-                        _formBounds = GetClientArea(m_ParentForm, _formClientBounds, False)
+                    If _originalClientArea.IsEmpty Then
+                        _originalClientArea = GetClientArea(m_ParentForm, _originalClientRectangle, False)
                         'When the form has no ControlBox the caption height is removed from the original size
                         If Not m_ParentForm.ControlBox Then
                             ' Without a ControlBox the saved height is reduced by the caption
                             ' height minus one border, but only once the form has a non-empty
                             ' location.
-                            If Not m_ParentForm.Location.IsEmpty Then _formBounds.Height -= SystemInformation.CaptionHeight - SystemInformation.BorderSize.Height
+                            If Not m_ParentForm.Location.IsEmpty Then _originalClientArea.Height -= SystemInformation.CaptionHeight - SystemInformation.BorderSize.Height
                         End If
                     End If
                     Dim bResizeVisible As Boolean = (_resizeMode = ResizeModeEnum.rmExtended) AndAlso m_ParentForm.Visible
                     'Get current form client area
                     Dim rSizeFromCaption As Rectangle = GetClientArea(m_ParentForm, m_ParentForm.ClientRectangle, bResizeVisible)
                     'Verify that the resize will be necessary, check is on client area of the form
-                    _heightScale = CSng(If(_formBounds.Height <> 0, rSizeFromCaption.Height / _formBounds.Height, 0))
-                    _fontScale = CSng(If(_formBounds.Width <> 0, rSizeFromCaption.Width / _formBounds.Width, 0))
+                    _heightScale = CSng(If(_originalClientArea.Height <> 0, rSizeFromCaption.Height / _originalClientArea.Height, 0))
+                    _widthScale = CSng(If(_originalClientArea.Width <> 0, rSizeFromCaption.Width / _originalClientArea.Width, 0))
                     ' The smaller of the two ratios (1.1 in the example) is what CurrentRatioFont
                     ' returns, so text never grows past the tighter dimension.
-                    _widthScale = Math.Min(_heightScale, _fontScale)
+                    _fontScale = Math.Min(_heightScale, _widthScale)
 
-                    _isDesignMode = False
+                    _controlPropertiesScaled = False
                     'Each ratio is compared with its previous value, because a change of width
                     'can also change height and so the other ratio
                     If bResetParams OrElse
-                       _heightScale <> _maxFontScale OrElse _fontScale <> _initialFontScale OrElse
-                       _widthScale <> _minFontScale Then
+                       _heightScale <> _lastHeightScale OrElse _widthScale <> _lastWidthScale OrElse
+                       _fontScale <> _lastFontScale Then
                         If _enabled Then
 
                             'Raise event if exists handler
@@ -134,14 +134,14 @@ Partial Public Class NetResize
                             RaiseEvent BeforeFormResizing(Me, EventArgs.Empty)
                             If Not (m_ParentForm.Controls Is Nothing) Then
                                 If m_ParentForm.Controls.Count > 0 Then
-                                    ResizeControlTree(m_ParentForm, _heightScale, _fontScale, _widthScale, _
-                                                    _formBounds, rSizeFromCaption, False, False)
+                                    ResizeControlTree(m_ParentForm, _heightScale, _widthScale, _fontScale, _
+                                                    _originalClientArea, rSizeFromCaption, False, False)
                                 End If
                             End If
                         End If
-                        _maxFontScale = _heightScale
-                        _initialFontScale = _fontScale
-                        _minFontScale = _widthScale
+                        _lastHeightScale = _heightScale
+                        _lastWidthScale = _widthScale
+                        _lastFontScale = _fontScale
 
                         If bSkipLayout Then
                             'Raise event if exists handler
@@ -157,10 +157,10 @@ Partial Public Class NetResize
                                 ' style reset once and the list is emptied, so no control is
                                 ' processed twice.
                                 If bResizeVisible Then
-                                    For Each oControl As Control In _extenderControls
+                                    For Each oControl As Control In _compositedHosts
                                         Call SetCompositedStyle(oControl, False, False, True)
                                     Next
-                                    _extenderControls.Clear()
+                                    _compositedHosts.Clear()
                                 End If
                             End If
                             bSkipLayout = False
@@ -170,10 +170,10 @@ Partial Public Class NetResize
                         End If
                         'When ratios did not change the stored visible controls are still updated
                     ElseIf bResizeVisible Then
-                        For Each oControl As Control In _extenderControls
+                        For Each oControl As Control In _compositedHosts
                             Call SetCompositedStyle(oControl, False, False, True)
                         Next
-                        _extenderControls.Clear()
+                        _compositedHosts.Clear()
                     End If
                 Finally
                     If Not m_ParentForm Is Nothing Then
@@ -197,7 +197,7 @@ Partial Public Class NetResize
     Private Sub SaveFormState(ByVal bSetAutoScroll As Boolean, ByVal bReset As Boolean)
         'Save form layout when autoscroll was disabled (just one time)
         If Not m_ParentForm Is Nothing Then
-            If _enabledState AndAlso _isConstructed Then
+            If _isResizeActive AndAlso _isConstructed Then
                 ' A call with bSetAutoScroll False marks the form as minimized, so later calls
                 ' with False are skipped until one with True arrives.
                 If Not _isMinimized OrElse bSetAutoScroll Then
@@ -207,25 +207,24 @@ Partial Public Class NetResize
                         With m_ParentForm
                             _savedLeft = .Left
                             _savedTop = .Top
-                            _originalHeight = .RestoreBounds.Width
-                            _formWidth = .RestoreBounds.Height
+                            _originalFormWidth = .RestoreBounds.Width
+                            _originalFormHeight = .RestoreBounds.Height
                             _formWindowState = .WindowState
                         End With
-                        _formClientBounds = m_ParentForm.ClientRectangle
+                        _originalClientRectangle = m_ParentForm.ClientRectangle
                         'Reset variables that stores ratios used for resize
-                        _maxFontScale = 1
-                        _initialFontScale = 1
-                        _minFontScale = 1
+                        _lastHeightScale = 1
+                        _lastWidthScale = 1
+                        _lastFontScale = 1
                         _heightScale = 1
-                        _fontScale = 1
                         _widthScale = 1
+                        _fontScale = 1
                         'Set form to max ever value
                         With m_ParentForm
-                            If _isMaximized Then
-                                ' MinimumSize is built from the two stored restore-bound values in
-                                ' the order they were read, so it equals the restore size;
-                                ' otherwise any minimum is cleared. Any maximum is always cleared.
-                                .MinimumSize = New Size(_originalHeight, _formWidth)
+                            If _originalMinimumSize Then
+                                ' MinimumSize is the saved restore size; otherwise any minimum is
+                                ' cleared. Any maximum is always cleared.
+                                .MinimumSize = New Size(_originalFormWidth, _originalFormHeight)
                             ElseIf Not .MinimumSize.Equals(Size.Empty) Then
                                 .MinimumSize = New Size(0, 0)
                             End If
@@ -318,7 +317,7 @@ Partial Public Class NetResize
     Public Sub Refresh()
         If Not m_ParentForm Is Nothing Then
             ' Passing True forces a full pass even when the ratios have not changed.
-            If _enabledState Then ResizeForm(True)
+            If _isResizeActive Then ResizeForm(True)
         End If
     End Sub
     'Gets/Sets if only form size (and not location) will be restored
@@ -327,10 +326,10 @@ Partial Public Class NetResize
     <Category("NetResize")> _
     Public Property RestoreSizeOnly() As Boolean
         Get
-            Return _isLoaded
+            Return _restoreSizeOnly
         End Get
         Set(ByVal Value As Boolean)
-            _isLoaded = Value
+            _restoreSizeOnly = Value
         End Set
     End Property
 
@@ -416,10 +415,10 @@ Partial Public Class NetResize
     <Category("NetResize")> _
     Public Property AutoSaveLayout() As Boolean
         Get
-            Return _isInitializing
+            Return _autoSaveLayout
         End Get
         Set(ByVal Value As Boolean)
-            _isInitializing = Value
+            _autoSaveLayout = Value
         End Set
     End Property
 
@@ -429,7 +428,7 @@ Partial Public Class NetResize
     Public ReadOnly Property CurrentRatioFont() As Single
         Get
             ' This is the smaller of the height and width ratios.
-            Return _widthScale
+            Return _fontScale
         End Get
     End Property
     <Browsable(False)> _
@@ -449,7 +448,7 @@ Partial Public Class NetResize
         'Read only property to get current Width (horizontal) ratio
         Get
             ' This is the width ratio, the current client width divided by the saved one.
-            Return _fontScale
+            Return _widthScale
         End Get
     End Property
 
@@ -458,16 +457,16 @@ Partial Public Class NetResize
     <Category("NetResize")> _
     Public Property DataGridViewAutoResize() As Boolean
         Get
-            Return _autoSizeForm
+            Return _dataGridViewAutoResize
         End Get
         Set(ByVal Value As Boolean)
             ' The form is refreshed only on an actual change, at run time, with a parent form and
             ' once the component has been enabled.
-            If _autoSizeForm <> Value Then
-                _autoSizeForm = Value
+            If _dataGridViewAutoResize <> Value Then
+                _dataGridViewAutoResize = Value
                 If Not DesignMode Then
                     If Not m_ParentForm Is Nothing Then
-                        If _enabledState Then Refresh()
+                        If _isResizeActive Then Refresh()
                     End If
                 End If
             End If
@@ -485,7 +484,7 @@ Partial Public Class NetResize
                 _dataGridColumnsAutoSize = Value
                 If Not DesignMode Then
                     If Not m_ParentForm Is Nothing Then
-                        If _enabledState Then Refresh()
+                        If _isResizeActive Then Refresh()
                     End If
                 End If
             End If
@@ -503,7 +502,7 @@ Partial Public Class NetResize
                 _autoSizeDataGridHeaderHeight = Value
                 If Not DesignMode Then
                     If Not m_ParentForm Is Nothing Then
-                        If _enabledState Then Refresh()
+                        If _isResizeActive Then Refresh()
                     End If
                 End If
             End If
@@ -521,7 +520,7 @@ Partial Public Class NetResize
                 _dataGridRowsAutoSize = Value
                 If Not DesignMode Then
                     If Not m_ParentForm Is Nothing Then
-                        If _enabledState Then Refresh()
+                        If _isResizeActive Then Refresh()
                     End If
                 End If
             End If
@@ -540,7 +539,7 @@ Partial Public Class NetResize
                 _listViewAutoSizeEnabled = Value
                 If Not DesignMode Then
                     If Not m_ParentForm Is Nothing Then
-                        If _enabledState Then Refresh()
+                        If _isResizeActive Then Refresh()
                     End If
                 End If
             End If

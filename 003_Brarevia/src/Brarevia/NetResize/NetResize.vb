@@ -27,67 +27,67 @@ Namespace Brarevia.NetResize
 
 		Private _components As System.ComponentModel.IContainer
 
-		Private _isInitializing As Boolean = False
+		Private _autoSaveLayout As Boolean = False
 		Private _controlAnchors As New Dictionary(Of Control, AnchorInfo)
-		Private _formBounds As Rectangle = Rectangle.Empty
-		Private _widthScale As Single = 1.0F
-		Private _heightScale As Single = 1.0F
+		Private _originalClientArea As Rectangle = Rectangle.Empty
 		Private _fontScale As Single = 1.0F
-		Private _autoSizeForm As Boolean = False
+		Private _heightScale As Single = 1.0F
+		Private _widthScale As Single = 1.0F
+		Private _dataGridViewAutoResize As Boolean = False
 		Private _dataGridColumnsAutoSize As DataGridViewAutoSizeColumnsMode = DataGridViewAutoSizeColumnsMode.AllCells
 		Private _autoSizeDataGridHeaderHeight As Boolean = True
 		Private _dataGridRowsAutoSize As DataGridViewAutoSizeRowsMode = DataGridViewAutoSizeRowsMode.AllCellsExceptHeaders
 		Private _listViewAutoSizeEnabled As Boolean = False
 		Private _columnHeaderAutoResizeStyle As ColumnHeaderAutoResizeStyle = ColumnHeaderAutoResizeStyle.ColumnContent
 		Private _isDisposed As Boolean = False
-		Private _autoScrollEnabled As Boolean = True
+		Private _dpiAutoResize As Boolean = True
 		Private _designDpi As Integer = 96
 		Private _baseFontScale As Single = 1.0F
 		Private _bypassFontCache As Boolean = False
 		Private _enabled As Boolean = True
-		Private _childControls As New List(Of Control)
+		Private _excludedResizeControls As New List(Of Control)
 		Private _excludedResizeFonts As New List(Of Control)
-		Private _extenderByName As New Dictionary(Of String, ResizeOptions)
-		Private _extenderControls As New List(Of Control)
-		Private _fontResizeEnabled As Boolean = True
+		Private _settingsByTypeName As New Dictionary(Of String, ResizeOptions)
+		Private _compositedHosts As New List(Of Control)
+		Private _fontScaleDialogEnabled As Boolean = True
 		Private _dialogOpacityEnabled As Boolean = True
-		Private _currentFontScale As Integer = 100
+		Private _fontScalePercent As Integer = 100
 		Private _fontScaleSaveRestore As Boolean = True
 		Private _fontScaleShortcutKeys As Keys = Keys.Z Or Keys.Shift Or Keys.Control
 		Private _fadeEnabled As Boolean = False
-		Private _borderMargin As Integer = 15
-		Private _gradientBorder As Boolean = False
+		Private _fadeSpeed As Integer = 15
+		Private _gradientEnabled As Boolean = False
 		Private _gradientEndColor As Color = SystemColors.Control
 		Private _gradientMode As LinearGradientMode = LinearGradientMode.Vertical
 		Private _gradientStartColor As Color = SystemColors.ControlLightLight
 		Private _isConstructed As Boolean = False
 		Private _clientRectangleSaved As Boolean = False
-		Private _enabledState As Boolean = False
+		Private _isResizeActive As Boolean = False
 		Private _formLoaded As Boolean = False
-		Private _isEnabled As Boolean = True
-		Private _minFontScale As Single = 1.0F
-		Private _maxFontScale As Single = 1.0F
-		Private _initialFontScale As Single = 1.0F
-		Private _formClientBounds As Rectangle = Rectangle.Empty
-		Private _formWidth As Integer = 0
+		Private _labelsAutoEllipse As Boolean = True
+		Private _lastFontScale As Single = 1.0F
+		Private _lastHeightScale As Single = 1.0F
+		Private _lastWidthScale As Single = 1.0F
+		Private _originalClientRectangle As Rectangle = Rectangle.Empty
+		Private _originalFormHeight As Integer = 0
 		Private _savedLeft As Integer = 0
 		Private _isMinimized As Boolean = False
 		Private _savedTop As Integer = 0
-		Private _originalHeight As Integer = 0
+		Private _originalFormWidth As Integer = 0
 		Private _formWindowState As FormWindowState = FormWindowState.Normal
-		Private _isMaximized As Boolean = False
+		Private _originalMinimumSize As Boolean = False
 		Private _parentContainer As ContainerControl = Nothing
 		Private WithEvents m_ParentForm As Form = Nothing
 		Private _formClosed As Boolean = False
-		Private _isDesignMode As Boolean = False
-		Private _childInfos As ControlResizeInfo() = New ControlResizeInfo() {}
-		Private _fontInfos As ControlResizeInfo() = New ControlResizeInfo() {}
-		Private _groupControlInfos As ControlResizeInfo() = New ControlResizeInfo() {}
-		Private _fontCacheEnabled As Boolean = True
+		Private _controlPropertiesScaled As Boolean = False
+		Private _fontProperties As ControlResizeInfo() = New ControlResizeInfo() {}
+		Private _heightProperties As ControlResizeInfo() = New ControlResizeInfo() {}
+		Private _widthProperties As ControlResizeInfo() = New ControlResizeInfo() {}
+		Private _resizeFont As Boolean = True
 		Private _fontCache As New Dictionary(Of String, Font)
 		Private _resizeMode As ResizeModeEnum = ResizeModeEnum.rmExtended
 		Private Const _debugLogging As Boolean = False
-		Private _isLoaded As Boolean = False
+		Private _restoreSizeOnly As Boolean = False
 
 #Region "Methods, Properties & Events"
 
@@ -206,7 +206,7 @@ Namespace Brarevia.NetResize
 		''' </summary>
 		Private Function canResizeForm() As Boolean
 			If Not Me.m_ParentForm Is Nothing Then
-				If Me._enabledState AndAlso Me._isConstructed Then
+				If Me._isResizeActive AndAlso Me._isConstructed Then
 					Return Me._clientRectangleSaved
 				End If
 			End If
@@ -229,7 +229,7 @@ Namespace Brarevia.NetResize
 			' With bCollectHosts the host list is rebuilt from scratch. It is still cleared when
 			' oControl is Nothing.
 			If bCollectHosts Then
-				Me._extenderControls.Clear()
+				Me._compositedHosts.Clear()
 			End If
 
 			If Not oControl Is Nothing Then
@@ -249,7 +249,7 @@ Namespace Brarevia.NetResize
 							' Children that host controls of their own are made composited, and
 							' each with a window is recorded, also when it was composited before.
 							If Me.SetCompositedStyle(oCtl, True, True, False) OrElse oCtl.IsHandleCreated Then
-								Me._extenderControls.Add(oCtl)
+								Me._compositedHosts.Add(oCtl)
 							End If
 						End If
 					End If
