@@ -2,22 +2,22 @@ Namespace Options
 Friend Class ResizeOptions
 
     ''' <summary>
-    ''' Every option defaults to True, so the parameterless constructor leaves width, height, focus
-    ''' tracking and auto sizing on.
+    ''' Every option defaults to True, so the parameterless constructor leaves the resizing of
+    ''' children, font, control and multiline text box on.
     ''' </summary>
-    Public ResizeWidthEnabled As Boolean = True
-    Public ResizeHeightEnabled As Boolean = True
-    Public FocusTrackingEnabled As Boolean = True
-    Public AutoSizeEnabled As Boolean = True
+    Public ResizeChildren As Boolean = True
+    Public ResizeFont As Boolean = True
+    Public ResizeControl As Boolean = True
+    Public ResizeTextBoxMultiline As Boolean = True
 
     Public Sub New()
     End Sub
 
-    Public Sub New(ByVal resizeWidth As Boolean, ByVal resizeHeight As Boolean, ByVal focusTracking As Boolean, ByVal autoSize As Boolean)
-        ResizeWidthEnabled = resizeWidth
-        ResizeHeightEnabled = resizeHeight
-        FocusTrackingEnabled = focusTracking
-        AutoSizeEnabled = autoSize
+    Public Sub New(ByVal bResizeChildren As Boolean, ByVal bResizeFont As Boolean, ByVal bResizeControl As Boolean, ByVal bResizeTextBoxMultiline As Boolean)
+        ResizeChildren = bResizeChildren
+        ResizeFont = bResizeFont
+        ResizeControl = bResizeControl
+        ResizeTextBoxMultiline = bResizeTextBoxMultiline
     End Sub
 
 End Class

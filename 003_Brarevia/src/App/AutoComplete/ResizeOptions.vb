@@ -1,21 +1,21 @@
 Namespace App.AutoComplete
 ''' <summary>
-''' Per-control layout flags; the parameterless constructor leaves all four True.
+''' Per-type layout flags; the parameterless constructor leaves all four True.
 ''' </summary>
 Friend Class ResizeOptions
-    Public Enabled As Boolean = True
-    Public Visible As Boolean = True
-    Public Resizable As Boolean = True
-    Public Movable As Boolean = True
+    Public ResizeChildren As Boolean = True
+    Public ResizeFont As Boolean = True
+    Public ResizeControl As Boolean = True
+    Public ResizeTextBoxMultiline As Boolean = True
 
     Public Sub New()
     End Sub
 
-    Public Sub New(isEnabled As Boolean, isVisible As Boolean, isResizable As Boolean, isMovable As Boolean)
-        Enabled = isEnabled
-        Visible = isVisible
-        Resizable = isResizable
-        Movable = isMovable
+    Public Sub New(bResizeChildren As Boolean, bResizeFont As Boolean, bResizeControl As Boolean, bResizeTextBoxMultiline As Boolean)
+        ResizeChildren = bResizeChildren
+        ResizeFont = bResizeFont
+        ResizeControl = bResizeControl
+        ResizeTextBoxMultiline = bResizeTextBoxMultiline
     End Sub
 
 End Class

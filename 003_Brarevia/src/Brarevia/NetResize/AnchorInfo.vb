@@ -52,10 +52,10 @@ Friend Class AnchorInfo
         _control = control
 
         Dim sTypeName As String = control.GetType().FullName
-        ResizeChildren = owner.GetResizeChildren2(sTypeName)
-        ResizeFont = owner.GetResizeFont2(sTypeName)
-        ResizeControl = owner.GetResizeControl2(sTypeName)
-        ResizeTextBoxMultiline = owner.GetResizeTextBoxMultiline2(sTypeName)
+        ResizeChildren = owner.GetDefaultResizeChildren(sTypeName)
+        ResizeFont = owner.GetDefaultResizeFont(sTypeName)
+        ResizeControl = owner.GetDefaultResizeControl(sTypeName)
+        ResizeTextBoxMultiline = owner.GetDefaultResizeTextBoxMultiline(sTypeName)
 
         TakeOriginalBounds()
         TakeOriginalFonts()

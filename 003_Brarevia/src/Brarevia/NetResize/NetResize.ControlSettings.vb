@@ -14,9 +14,8 @@ Partial Public Class NetResize
     'the font objects created
 
     ''' <summary>
-    ''' Arguments are in the order enabled, visible, resizable, movable. The getters below read
-    ''' Enabled for children, Visible for fonts, Resizable for the control itself and Movable for
-    ''' multiline text boxes. A name added twice keeps only the values from its later call.
+    ''' Arguments are in the order children, font, control, multiline text box, the four flags the
+    ''' getters below read. A name added twice keeps only the values from its later call.
     ''' </summary>
     Private Sub InitializeControlSettings()
         SetControlSettings(ResourceStrings.ReadString(1737), True, True, False, True)
@@ -134,11 +133,11 @@ Partial Public Class NetResize
     ''' A name with no settings, either direct or inherited from a dotted prefix, defaults to True.
     ''' This means unconfigured controls get every kind of resizing.
     ''' </summary>
-    Friend Function GetResizeChildren2(ByVal name As String) As Boolean
+    Friend Function GetDefaultResizeChildren(ByVal name As String) As Boolean
         Dim result As Boolean
         Dim settings As ResizeOptions = FindControlSettings(name)
         If settings IsNot Nothing Then
-            result = settings.Enabled
+            result = settings.ResizeChildren
         Else
             result = True
         End If
@@ -146,13 +145,13 @@ Partial Public Class NetResize
     End Function
 
     ''' <summary>
-    ''' Same lookup as the other getters, but this one reads the Visible flag.
+    ''' Same lookup as the other getters, but this one reads the ResizeFont flag.
     ''' </summary>
-    Friend Function GetResizeFont2(ByVal name As String) As Boolean
+    Friend Function GetDefaultResizeFont(ByVal name As String) As Boolean
         Dim result As Boolean
         Dim settings As ResizeOptions = FindControlSettings(name)
         If settings IsNot Nothing Then
-            result = settings.Visible
+            result = settings.ResizeFont
         Else
             result = True
         End If
@@ -160,13 +159,13 @@ Partial Public Class NetResize
     End Function
 
     ''' <summary>
-    ''' Same lookup as the other getters, but this one reads the Movable flag.
+    ''' Same lookup as the other getters, but this one reads the ResizeTextBoxMultiline flag.
     ''' </summary>
-    Friend Function GetResizeTextBoxMultiline2(ByVal name As String) As Boolean
+    Friend Function GetDefaultResizeTextBoxMultiline(ByVal name As String) As Boolean
         Dim result As Boolean
         Dim settings As ResizeOptions = FindControlSettings(name)
         If settings IsNot Nothing Then
-            result = settings.Movable
+            result = settings.ResizeTextBoxMultiline
         Else
             result = True
         End If
@@ -174,13 +173,13 @@ Partial Public Class NetResize
     End Function
 
     ''' <summary>
-    ''' Same lookup as the other getters, but this one reads the Resizable flag.
+    ''' Same lookup as the other getters, but this one reads the ResizeControl flag.
     ''' </summary>
-    Friend Function GetResizeControl2(ByVal name As String) As Boolean
+    Friend Function GetDefaultResizeControl(ByVal name As String) As Boolean
         Dim result As Boolean
         Dim settings As ResizeOptions = FindControlSettings(name)
         If settings IsNot Nothing Then
-            result = settings.Resizable
+            result = settings.ResizeControl
         Else
             result = True
         End If
@@ -216,16 +215,16 @@ Partial Public Class NetResize
     ''' An existing entry is updated in place instead of being added again, because Dictionary.Add
     ''' throws on a duplicate key. _settingsByTypeName must already exist before this is called.
     ''' </summary>
-    Private Sub SetControlSettings(ByVal name As String, ByVal enabled As Boolean, ByVal visible As Boolean, ByVal resizable As Boolean, ByVal movable As Boolean)
+    Private Sub SetControlSettings(ByVal name As String, ByVal resizeChildren As Boolean, ByVal resizeFont As Boolean, ByVal resizeControl As Boolean, ByVal resizeTextBoxMultiline As Boolean)
         If _settingsByTypeName.ContainsKey(name) Then
             Dim settings As ResizeOptions = _settingsByTypeName(name)
-            settings.Enabled = enabled
-            settings.Visible = visible
-            settings.Resizable = resizable
-            settings.Movable = movable
+            settings.ResizeChildren = resizeChildren
+            settings.ResizeFont = resizeFont
+            settings.ResizeControl = resizeControl
+            settings.ResizeTextBoxMultiline = resizeTextBoxMultiline
             Return
         End If
-        _settingsByTypeName.Add(name, New ResizeOptions(enabled, visible, resizable, movable))
+        _settingsByTypeName.Add(name, New ResizeOptions(resizeChildren, resizeFont, resizeControl, resizeTextBoxMultiline))
     End Sub
 
     ''' <summary>

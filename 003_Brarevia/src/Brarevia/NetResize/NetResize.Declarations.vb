@@ -38,7 +38,7 @@ Partial Public Class NetResize
     Private Structure ControlResizeInfo
         Dim Target As Object
         Dim Name As String
-        Dim Index As Integer
+        Dim OriginalValue As Integer
     End Structure
 
     ' - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - - 

@@ -17,13 +17,13 @@ Partial Public Class NetResize
 
 #Region " Properties Fields "
 	''' <summary>
-	''' Apply the composited style to all the child controls of the form that contain other controls.
+	''' Remove the composited style from all the child controls of the form that contain other controls.
 	''' </summary>
-	Private Sub ResizeAllChildren(oParentControl As Form)
+	Private Sub ClearCompositedStyle(oParentControl As Form)
 		If oParentControl Is Nothing Then Return
 		'Cycle all main form controls
 		For Each oControl As Control In oParentControl.Controls
-			' Only direct children that host other controls get the composited style.
+			' Only direct children that host other controls can have the composited style.
 			If oControl.HasChildren = True Then
 				SetCompositedStyle(oControl, False, False, True)
 			End If
@@ -488,7 +488,7 @@ Partial Public Class NetResize
 			oFont.Target = oControl
 			oFont.Name = sPropertyName
 			' The size is stored times 100 as an integer. Example: 8.25 is stored as 825.
-			oFont.Index = CInt(oFontSource.Size * 100)
+			oFont.OriginalValue = CInt(oFontSource.Size * 100)
 
 			iTotal = _fontProperties.Length
 
@@ -521,7 +521,7 @@ Partial Public Class NetResize
 		oVertical.Target = oControl
 		oVertical.Name = sPropertyName
 		' CInt of Nothing gives 0, so a property that returns Nothing is recorded with Index 0.
-		oVertical.Index = CInt(GetPropertyValue(oControl, sPropertyName))
+		oVertical.OriginalValue = CInt(GetPropertyValue(oControl, sPropertyName))
 
 		iTotal = _heightProperties.Length
 
@@ -544,7 +544,7 @@ Partial Public Class NetResize
 		oOrizontal = New ControlResizeInfo
 		oOrizontal.Target = oControl
 		oOrizontal.Name = sPropertyName
-		oOrizontal.Index = CInt(GetPropertyValue(oControl, sPropertyName))
+		oOrizontal.OriginalValue = CInt(GetPropertyValue(oControl, sPropertyName))
 
 		iTotal = _widthProperties.Length
 

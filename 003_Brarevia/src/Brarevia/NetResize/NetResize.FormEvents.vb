@@ -145,7 +145,7 @@ Namespace Brarevia.NetResize
             If Me._fadeEnabled Then FormFadeOut()
         End Sub
 
-        Private Sub SetParentProperty(sender As Object, e As EventArgs) Handles m_ParentForm.HandleCreated
+        Private Sub OnParentHandleCreated(sender As Object, e As EventArgs) Handles m_ParentForm.HandleCreated
             If m_ParentForm Is Nothing Then Exit Sub
             ' The property is set again on each handle creation, because a recreated handle does
             ' not keep window properties. The value is 1 when enabled and 0 otherwise.
@@ -198,10 +198,10 @@ Namespace Brarevia.NetResize
             '>>> check runtime license
             License.Validate()
         End Sub
-        Private Sub ResetResizeState(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_ParentForm.StyleChanged
+        Private Sub OnParentStyleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles m_ParentForm.StyleChanged
             SaveFormState(False, False)
         End Sub
-        Private Sub OnParentDisposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
+        Private Sub OnDisposed(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Disposed
             ' Disposed can be raised more than once, and this flag makes the cleanup run only
             ' once.
             If _isDisposed Then Exit Sub

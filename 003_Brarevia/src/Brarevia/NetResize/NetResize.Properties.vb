@@ -143,8 +143,8 @@ Partial Public Class NetResize
             ' Adding collects into both lists, using the Children option, while removing takes the
             ' control out of both. The single-list properties below touch only one list each.
             If value Then
-                CollectResizableControls(_excludedResizeControls, oControl, Children)
-                CollectResizableControls(_excludedResizeFonts, oControl, Children)
+                AddControlsToList(_excludedResizeControls, oControl, Children)
+                AddControlsToList(_excludedResizeFonts, oControl, Children)
                 Return
             End If
             RemoveControlsFromList(_excludedResizeControls, oControl)
@@ -160,7 +160,7 @@ Partial Public Class NetResize
         End Get
         Set(value As Boolean)
             If value Then
-                CollectResizableControls(_excludedResizeControls, oControl, Children)
+                AddControlsToList(_excludedResizeControls, oControl, Children)
                 Return
             End If
             RemoveControlsFromList(_excludedResizeControls, oControl)
@@ -176,7 +176,7 @@ Partial Public Class NetResize
         End Get
         Set(value As Boolean)
             If value Then
-                CollectResizableControls(_excludedResizeFonts, oControl, Children)
+                AddControlsToList(_excludedResizeFonts, oControl, Children)
                 Return
             End If
             RemoveControlsFromList(_excludedResizeFonts, oControl)
@@ -634,10 +634,10 @@ Partial Public Class NetResize
         End Get
         Set(value As ResizeModeEnum)
             _resizeMode = value
-            ' Any mode other than rmExtended resizes all children as soon as it is set. Switching
-            ' back to rmExtended only stores the value.
+            ' Any mode other than rmExtended clears the composited style of the children as soon
+            ' as it is set. Switching back to rmExtended only stores the value.
             If _resizeMode <> ResizeModeEnum.rmExtended Then
-                ResizeAllChildren(m_ParentForm)
+                ClearCompositedStyle(m_ParentForm)
             End If
         End Set
     End Property

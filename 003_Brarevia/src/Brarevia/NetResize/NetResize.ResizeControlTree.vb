@@ -343,8 +343,8 @@ Partial Public Class NetResize
                         For index As Integer = 0 To _fontProperties.Length - 1
                             ' Index holds the original font size times 100, so 950 means 9.5pt.
                             ' Entries with Index 0 are skipped.
-                            If _fontProperties(index).Index <> 0 Then
-                                newFontSize = CSng(_fontProperties(index).Index / 100.0)
+                            If _fontProperties(index).OriginalValue <> 0 Then
+                                newFontSize = CSng(_fontProperties(index).OriginalValue / 100.0)
                                 newFontSize = CSng(Math.Round(newFontSize * fontScale, 2))
                                 newFont = DirectCast(GetPropertyValue(_fontProperties(index).Target, _fontProperties(index).Name), Font)
                                 SetNestedObject(_fontProperties(index).Target, _fontProperties(index).Name, GetScaledFont(newFont, newFontSize))
@@ -352,11 +352,11 @@ Partial Public Class NetResize
                         Next
                         If Not keepY Then
                             For index As Integer = 0 To _heightProperties.Length - 1
-                                If _heightProperties(index).Index <> 0 Then
+                                If _heightProperties(index).OriginalValue <> 0 Then
                                     ' Index here holds an original height in pixels and is scaled
                                     ' only when vertical scaling applies. CInt rounds halves to
                                     ' even.
-                                    newHeight = _heightProperties(index).Index
+                                    newHeight = _heightProperties(index).OriginalValue
                                     newHeight = CInt(newHeight * heightScale)
                                     SetNestedValue(_heightProperties(index).Target, _heightProperties(index).Name, newHeight)
                                 End If
@@ -364,8 +364,8 @@ Partial Public Class NetResize
                         End If
                         If Not keepX Then
                             For index As Integer = 0 To _widthProperties.Length - 1
-                                If _widthProperties(index).Index <> 0 Then
-                                    newWidth = _widthProperties(index).Index
+                                If _widthProperties(index).OriginalValue <> 0 Then
+                                    newWidth = _widthProperties(index).OriginalValue
                                     newWidth = CInt(newWidth * widthScale)
                                     SetNestedValue(_widthProperties(index).Target, _widthProperties(index).Name, newWidth)
                                 End If

@@ -9,7 +9,7 @@ Partial Public Class NetResize
 #Region " Private Methods "
 
   'Recursive functions which add a control and its children to a list or remove them from it
-    Private Sub CollectResizableControls(ByVal oControlList As List(Of Control), ByVal oControl As Control, ByVal enumCommand As ExcludedResizeEnum)
+    Private Sub AddControlsToList(ByVal oControlList As List(Of Control), ByVal oControl As Control, ByVal enumCommand As ExcludedResizeEnum)
         ' Only erAll adds the control itself; its children are always added, so erChildren
         ' leaves the control out and takes its children. The Contains check keeps the list free of
         ' duplicates.
@@ -19,7 +19,7 @@ Partial Public Class NetResize
         If HasResizableChildren(oControl) Then
             Dim oChild As Control = Nothing
             For Each oChild In oControl.Controls
-                CollectResizableControls(oControlList, oChild, ExcludedResizeEnum.erAll)
+                AddControlsToList(oControlList, oChild, ExcludedResizeEnum.erAll)
             Next
         End If
     End Sub
