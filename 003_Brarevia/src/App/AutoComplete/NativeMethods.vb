@@ -54,36 +54,15 @@ Friend NotInheritable Class NativeMethods
     End Function
 
     <DllImport("user32.dll")>
-    Private Shared Function GetActiveWindow() As IntPtr
+    Friend Shared Function GetActiveWindow() As IntPtr
     End Function
 
     <DllImport("user32.dll")>
-    Private Shared Function IsChild(hWndParent As IntPtr, hWnd As IntPtr) As Boolean
+    Friend Shared Function IsChild(hWndParent As IntPtr, hWnd As IntPtr) As Boolean
     End Function
 
     <DllImport("user32.dll")>
-    Private Shared Function SetFocus(hWnd As IntPtr) As IntPtr
-    End Function
-
-    ''' <summary>
-    ''' The active top-level window.
-    ''' </summary>
-    Friend Shared Function GetTopLevelParent() As IntPtr
-        Return GetActiveWindow()
-    End Function
-
-    ''' <summary>
-    ''' Whether hWnd is a child window of parent.
-    ''' </summary>
-    Friend Shared Function IsParentSameName(parent As IntPtr, hWnd As IntPtr) As Boolean
-        Return IsChild(parent, hWnd)
-    End Function
-
-    ''' <summary>
-    ''' Gives hWnd the focus and returns the window that had it.
-    ''' </summary>
-    Friend Shared Function FindFocusable(hWnd As IntPtr) As IntPtr
-        Return SetFocus(hWnd)
+    Friend Shared Function SetFocus(hWnd As IntPtr) As IntPtr
     End Function
 
     ''' <summary>
@@ -100,14 +79,6 @@ Friend NotInheritable Class NativeMethods
     Friend Shared Sub RefreshWindowStyle(hWnd As IntPtr)
         SetWindowPos(hWnd, IntPtr.Zero, 0, 0, 0, 0, SWP_FRAMECHANGED Or SWP_NOMOVE Or SWP_NOSIZE Or SWP_NOZORDER)
     End Sub
-
-    Friend Shared Function IsResizeEnabled(owner As Global.Brarevia.NetResize.NetResize, control As Control) As Boolean
-        Return owner.GetResizeChildren(control)
-    End Function
-
-    Friend Shared Function RoundToInt(value As Single) As Integer
-        Return CInt(value)
-    End Function
 
     ''' <summary>
     ''' Packs low into the low word and high into the high word.

@@ -143,10 +143,10 @@ Partial Public Class NetResize
 				' The native lookups run only when Focus() fails on a handle-created, visible,
 				' enabled tab stop.
 				If Not oControl.Focus() AndAlso oControl.IsHandleCreated AndAlso oControl.Visible AndAlso oControl.Enabled AndAlso oControl.TabStop Then
-					Dim oTopParent As IntPtr = NativeMethods.GetTopLevelParent()
-					If Not oTopParent.Equals(IntPtr.Zero) Then
-						If NativeMethods.IsParentSameName(oTopParent, oControl.Handle) Then
-							Dim oHwndPrev As IntPtr = NativeMethods.FindFocusable(oControl.Handle)
+					Dim oActiveWindow As IntPtr = NativeMethods.GetActiveWindow()
+					If Not oActiveWindow.Equals(IntPtr.Zero) Then
+						If NativeMethods.IsChild(oActiveWindow, oControl.Handle) Then
+							NativeMethods.SetFocus(oControl.Handle)
 						End If
 					End If
 				End If
@@ -316,7 +316,7 @@ Partial Public Class NetResize
 
 		' When resizing is not enabled for the control, its children are reported as absent even
 		' if it has some.
-		If NativeMethods.IsResizeEnabled(Me, oControlToAdd) Then
+		If GetResizeChildren(oControlToAdd) Then
 			Return (oControlToAdd.Controls IsNot Nothing AndAlso
 			oControlToAdd.Controls.Count > 0)
 		Else

@@ -130,7 +130,7 @@ Partial Public Class NetResize
                                 If tabs.SizeMode = TabSizeMode.Normal OrElse tabs.SizeMode = TabSizeMode.FillToRight Then
                                     ' Padding values are clamped at zero and packed as 16-bit
                                     ' values, so anything above 32767 wraps.
-                                    Dim padX As Integer = NativeMethods.RoundToInt(info.TabPadding.X * tabScaleX)
+                                    Dim padX As Integer = CInt(info.TabPadding.X * tabScaleX)
                                     Dim padY As Integer = CInt(info.TabPadding.Y * tabScaleY)
                                     If padX < 0 Then
                                         padX = 0
