@@ -315,7 +315,7 @@ Friend Class AutoCompleteDropDown
 
                             Me.IsVisible = True
                             If Me.m_TextBox.IsHandleCreated Then
-                                Dim result As Boolean = NativeMethods.SetProp(Me.m_TextBox.Handle, ResourceStrings.ReadString(106), New IntPtr(1))
+                                NativeMethods.SetProp(Me.m_TextBox.Handle, ResourceStrings.ReadString(106), New IntPtr(1))
                             End If
                         End If
                     End If
@@ -748,7 +748,7 @@ Friend Class AutoCompleteDropDown
                 If selectText Then
                     ' Focus is handed back only when the text box can take input.
                     If (Not Me.m_TextBox Is Nothing) AndAlso Me.m_TextBox.IsHandleCreated AndAlso Me.m_TextBox.Visible AndAlso Me.m_TextBox.Enabled AndAlso Not Me.m_TextBox.ReadOnly Then
-                        Dim result As Boolean = Me.m_TextBox.Focus()
+                        Me.m_TextBox.Focus()
                     End If
                 End If
 

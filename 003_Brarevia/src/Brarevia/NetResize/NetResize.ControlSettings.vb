@@ -7,12 +7,6 @@ Partial Public Class NetResize
 
 #Region "Method"
 
-    'the controls and their anchor information
-
-    'the settings by control name
-
-    'the font objects created
-
     ''' <summary>
     ''' Arguments are in the order children, font, control, multiline text box, the four flags the
     ''' getters below read. A name added twice keeps only the values from its later call.

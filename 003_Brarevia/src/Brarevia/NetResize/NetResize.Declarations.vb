@@ -56,7 +56,7 @@ Partial Public Class NetResize
 
         ' The handler is removed first, so the style is applied only once, at the first handle
         ' creation. A handle created again later is not made composited through this path.
-        Dim blnChanged As Boolean = SetCompositedStyle(ctlControl, True, False, True)
+        SetCompositedStyle(ctlControl, True, False, True)
 
     End Sub
 

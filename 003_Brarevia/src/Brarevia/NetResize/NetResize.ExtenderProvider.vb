@@ -484,7 +484,6 @@ Partial Public Class NetResize
 			' Nothing fails on .Size below.
 			oFontSource = CType(GetPropertyValue(oControl, sPropertyName), Font)
 
-			oFont = New ControlResizeInfo
 			oFont.Target = oControl
 			oFont.Name = sPropertyName
 			' The size is stored times 100 as an integer. Example: 8.25 is stored as 825.
@@ -517,7 +516,6 @@ Partial Public Class NetResize
 		Dim oVertical As New ControlResizeInfo
 		Dim iTotal As Integer = 0
 
-		oVertical = New ControlResizeInfo
 		oVertical.Target = oControl
 		oVertical.Name = sPropertyName
 		' CInt of Nothing gives 0, so a property that returns Nothing is recorded with Index 0.
@@ -538,18 +536,17 @@ Partial Public Class NetResize
 	<Description("This method can be used to add automatic horizontal resize of controls properties other than standard ""Width"" property.")>
 	Public Sub AddControlPropertyWidth(oControl As Object, sPropertyName As String)
 
-		Dim oOrizontal As New ControlResizeInfo
+		Dim oHorizontal As New ControlResizeInfo
 		Dim iTotal As Integer = 0
 
-		oOrizontal = New ControlResizeInfo
-		oOrizontal.Target = oControl
-		oOrizontal.Name = sPropertyName
-		oOrizontal.OriginalValue = CInt(GetPropertyValue(oControl, sPropertyName))
+		oHorizontal.Target = oControl
+		oHorizontal.Name = sPropertyName
+		oHorizontal.OriginalValue = CInt(GetPropertyValue(oControl, sPropertyName))
 
 		iTotal = _widthProperties.Length
 
 		ReDim Preserve _widthProperties(iTotal)
-		_widthProperties(iTotal) = oOrizontal
+		_widthProperties(iTotal) = oHorizontal
 
 	End Sub
 
@@ -589,7 +586,7 @@ Partial Public Class NetResize
 
 		If _isResizeActive Then
 			If _isConstructed AndAlso _clientRectangleSaved Then
-				Dim oSettings As AnchorInfo = GetOrAddSettings(oControl)
+				GetOrAddSettings(oControl)
 				If HasResizableChildren(oControl) Then
 					RegisterControls(oControl.Controls)
 				End If

@@ -8,12 +8,6 @@ Namespace Brarevia.NetResize
     Partial Public Class NetResize
         Inherits Component
 
-#Region "Fields and Properties"
-
-        'Dictionary to store properties for every control 
-        'current form
-#End Region
-
         <Description("Restore state, position and size of form previously saved with LayoutSave method")>
         Public Sub LayoutRestore()
             If m_ParentForm Is Nothing Then Exit Sub

@@ -120,7 +120,7 @@ Partial Public Class NetResize
                                 ' Keeps the form's window property in step with Enabled: 1 when
                                 ' enabled, 0 when disabled. It is skipped while the form has no
                                 ' handle yet.
-                                Dim result As Boolean = NativeMethods.SetProp(m_ParentForm.Handle, ResourceStrings.ReadString(1631), New IntPtr(If(_enabled, 1, 0)))
+                                NativeMethods.SetProp(m_ParentForm.Handle, ResourceStrings.ReadString(1631), New IntPtr(If(_enabled, 1, 0)))
                             End If
                         End If
                         Refresh()
@@ -576,7 +576,7 @@ Partial Public Class NetResize
                             ' SetProp needs a window handle, so the flag is only written once the
                             ' handle exists. The value is 1 when enabled and 0 when disabled.
                             If m_ParentForm.IsHandleCreated Then
-                                Dim result As Boolean = NativeMethods.SetProp(m_ParentForm.Handle, ResourceStrings.ReadString(1631), New IntPtr(If(_enabled, 1, 0)))
+                                NativeMethods.SetProp(m_ParentForm.Handle, ResourceStrings.ReadString(1631), New IntPtr(If(_enabled, 1, 0)))
                             End If
                             ' KeyPreview lets the form see key presses before its focused control,
                             ' so FontScaleShortcutKeys works whichever control has focus.

@@ -8,9 +8,6 @@ Namespace Brarevia.NetResize
 Partial Public Class NetResize
     Inherits System.ComponentModel.Component
 
-#Region "Private Variables"
-#End Region
-
     ''' <summary>
     ''' Walks the direct children of parent and rescales each one that has settings whose
     ''' OriginalControl is that same control. It then recurses into the control's own children using
@@ -292,11 +289,10 @@ Partial Public Class NetResize
                                 End With
                             End If
                         ElseIf info.ResizeItems Then
-                            Dim container As Object = ctl
                             ' Each item is matched against the stored placements. Items without a
                             ' placement are left untouched.
-                            For itemIndex As Integer = 0 To CInt(CallByName(CallByName(container, ResourceStrings.ReadString(750), CallType.Get), ResourceStrings.ReadString(763), CallType.Get) - 1)
-                                Dim placement As ControlPlacement = info.FindItemPlacement(CallByName(CallByName(container, ResourceStrings.ReadString(750), CallType.Get), ResourceStrings.ReadString(774), CallType.Get, itemIndex))
+                            For itemIndex As Integer = 0 To CInt(CallByName(CallByName(ctl, ResourceStrings.ReadString(750), CallType.Get), ResourceStrings.ReadString(763), CallType.Get) - 1)
+                                Dim placement As ControlPlacement = info.FindItemPlacement(CallByName(CallByName(ctl, ResourceStrings.ReadString(750), CallType.Get), ResourceStrings.ReadString(774), CallType.Get, itemIndex))
                                 If placement IsNot Nothing Then
                                     newLeft = placement.OriginalLeft
                                     newTop = placement.OriginalTop
@@ -316,18 +312,16 @@ Partial Public Class NetResize
                                     ' All others get Location and Size, written only when the
                                     ' value differs.
                                     If TypeName(placement.Item) = ResourceStrings.ReadString(811) Then
-                                        Dim itemObject As Object = placement.Item
-                                        CallByName(itemObject, ResourceStrings.ReadString(830), CallType.Let, newLeft - scrollX)
-                                        CallByName(itemObject, ResourceStrings.ReadString(835), CallType.Let, newTop - scrollY)
-                                        CallByName(itemObject, ResourceStrings.ReadString(840), CallType.Let, newWidth)
-                                        CallByName(itemObject, ResourceStrings.ReadString(845), CallType.Let, newHeight)
+                                        CallByName(placement.Item, ResourceStrings.ReadString(830), CallType.Let, newLeft - scrollX)
+                                        CallByName(placement.Item, ResourceStrings.ReadString(835), CallType.Let, newTop - scrollY)
+                                        CallByName(placement.Item, ResourceStrings.ReadString(840), CallType.Let, newWidth)
+                                        CallByName(placement.Item, ResourceStrings.ReadString(845), CallType.Let, newHeight)
                                     Else
-                                        Dim itemObject As Object = placement.Item
-                                        If CInt(CallByName(itemObject, ResourceStrings.ReadString(850), CallType.Get)) <> newLeft OrElse CInt(CallByName(itemObject, ResourceStrings.ReadString(859), CallType.Get)) <> newTop Then
-                                            CallByName(itemObject, ResourceStrings.ReadString(1670), CallType.Let, New Point(newLeft - scrollX, newTop - scrollY))
+                                        If CInt(CallByName(placement.Item, ResourceStrings.ReadString(850), CallType.Get)) <> newLeft OrElse CInt(CallByName(placement.Item, ResourceStrings.ReadString(859), CallType.Get)) <> newTop Then
+                                            CallByName(placement.Item, ResourceStrings.ReadString(1670), CallType.Let, New Point(newLeft - scrollX, newTop - scrollY))
                                         End If
-                                        If CInt(CallByName(itemObject, ResourceStrings.ReadString(866), CallType.Get)) <> newWidth OrElse CInt(CallByName(itemObject, ResourceStrings.ReadString(877), CallType.Get)) <> newHeight Then
-                                            CallByName(itemObject, ResourceStrings.ReadString(1687), CallType.Let, New Size(newWidth, newHeight))
+                                        If CInt(CallByName(placement.Item, ResourceStrings.ReadString(866), CallType.Get)) <> newWidth OrElse CInt(CallByName(placement.Item, ResourceStrings.ReadString(877), CallType.Get)) <> newHeight Then
+                                            CallByName(placement.Item, ResourceStrings.ReadString(1687), CallType.Let, New Size(newWidth, newHeight))
                                         End If
                                     End If
                                 End If
@@ -420,11 +414,7 @@ Partial Public Class NetResize
                     If TypeOf ctl Is ScrollableControl Then
                         If DirectCast(ctl, ScrollableControl).AutoScroll Then
                             Try
-                                Dim ctlType As Type = ctl.GetType()
-                                Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
-                                Dim method As MethodInfo = ctlType.GetMethod(ResourceStrings.ReadString(1696), flags)
-                                Dim args As Object() = New Object() {True}
-                                method.Invoke(ctl, args)
+                                ctl.GetType().GetMethod(ResourceStrings.ReadString(1696), BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(ctl, New Object() {True})
                             Catch ex As Exception
                             End Try
                         End If

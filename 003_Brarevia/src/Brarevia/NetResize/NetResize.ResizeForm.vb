@@ -293,7 +293,7 @@ Partial Public Class NetResize
                     ' Items whose font equals the given font are skipped.
                     If Not oItem.Font.Equals(oFont) Then
                         ' The new size is rounded to two decimals, for example 8 x 1.1 = 8.8.
-                        Dim fSize As Single = CSng(Math.Round(CDbl(oItem.Font.Size * fRatio), 2))
+                        Dim fSize As Single = CSng(Math.Round(oItem.Font.Size * fRatio, 2))
                         Dim oNewFont As Font = GetScaledFont(oItem.Font, fSize)
                         ' When no scaled font is returned the item keeps its current font.
                         If Not oNewFont Is Nothing Then oItem.Font = oNewFont
