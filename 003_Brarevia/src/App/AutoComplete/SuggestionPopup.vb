@@ -12,7 +12,7 @@ Friend Class SuggestionPopup
     Private Const DROP_DOWN_ITEM_COUNT As Integer = 15
 
     Private m_bInClosing As Boolean = False
-    Private m_bFormActive As Boolean = False
+    Private m_bDroppedDown As Boolean = False
     Private WithEvents m_TextBox As TextBox = Nothing
     Private m_List As New List(Of String)
     Private m_bInUpdate As Boolean = False
@@ -34,7 +34,7 @@ Friend Class SuggestionPopup
     End Sub
 
     Private Sub Lst_DoubleClick(sender As Object, e As EventArgs) Handles Lst.DoubleClick
-        If m_bFormActive AndAlso Not m_bInClosing Then
+        If m_bDroppedDown AndAlso Not m_bInClosing Then
             If Lst.SelectedIndex > -1 Then
                 m_TextBox.Text = GetValueFromList(Lst.SelectedIndex)
                 m_TextBox.SelectionStart = (m_TextBox.Text.Length + 1)
@@ -45,7 +45,7 @@ Friend Class SuggestionPopup
     End Sub 'Lst_DoubleClick
 
     Private Sub Lst_KeyDown(sender As Object, e As KeyEventArgs) Handles Lst.KeyDown
-        If m_bFormActive AndAlso Not m_bInClosing Then
+        If m_bDroppedDown AndAlso Not m_bInClosing Then
             ' Return or Space in the list takes the selected entry, like a double-click.
             If Not e.Alt AndAlso Not e.Control AndAlso Not e.Shift AndAlso (e.KeyCode = Keys.Return OrElse e.KeyCode = Keys.Space) Then
                 e.Handled = True
@@ -69,7 +69,7 @@ Friend Class SuggestionPopup
 
     End Sub 'm_TextBox_Disposed
     Private Sub m_TextBox_EnabledChanged(sender As Object, e As EventArgs) Handles m_TextBox.EnabledChanged
-        If m_bFormActive AndAlso Not m_bInClosing Then
+        If m_bDroppedDown AndAlso Not m_bInClosing Then
             If Not m_TextBox.Enabled Then
                 ' No refocus is done, because a disabled box cannot take focus.
                 HideDropDown(False)
@@ -80,7 +80,7 @@ Friend Class SuggestionPopup
 
     Private Sub m_TextBox_KeyDown(sender As Object, e As KeyEventArgs) Handles m_TextBox.KeyDown
         If Not m_bInClosing Then
-            If m_bFormActive Then
+            If m_bDroppedDown Then
                 If Not e.Alt AndAlso Not e.Control AndAlso Not e.Shift Then
                     Select Case e.KeyCode
                         Case Keys.Return
@@ -186,13 +186,13 @@ Friend Class SuggestionPopup
     ''' box closes the list.
     ''' </summary>
     Private Sub m_TextBox_LocationChanged(sender As Object, e As EventArgs) Handles m_TextBox.LocationChanged
-        If m_bFormActive AndAlso Not m_bInClosing Then
+        If m_bDroppedDown AndAlso Not m_bInClosing Then
             HideDropDown(True)
         End If
 
     End Sub 'm_TextBox_LocationChanged
     Private Sub m_TextBox_LostFocus(sender As Object, e As EventArgs) Handles m_TextBox.LostFocus
-        If m_bFormActive AndAlso Not m_bInClosing Then
+        If m_bDroppedDown AndAlso Not m_bInClosing Then
             ' The list stays open when focus moves into the list itself, as it does when the list
             ' is clicked.
             If Not Lst.Focused Then
@@ -202,7 +202,7 @@ Friend Class SuggestionPopup
 
     End Sub 'm_TextBox_LostFocus
     Private Sub m_TextBox_ReadOnlyChanged(sender As Object, e As EventArgs) Handles m_TextBox.ReadOnlyChanged
-        If m_bFormActive AndAlso Not m_bInClosing Then
+        If m_bDroppedDown AndAlso Not m_bInClosing Then
             If m_TextBox.ReadOnly Then
                 HideDropDown(False)
             End If
@@ -211,13 +211,13 @@ Friend Class SuggestionPopup
     End Sub 'm_TextBox_ReadOnlyChanged
 
     Private Sub m_TextBox_SizeChanged(sender As Object, e As EventArgs) Handles m_TextBox.SizeChanged
-        If m_bFormActive AndAlso Not m_bInClosing Then
+        If m_bDroppedDown AndAlso Not m_bInClosing Then
             HideDropDown(True)
         End If
 
     End Sub 'm_TextBox_SizeChanged
     Private Sub m_TextBox_TextChanged(sender As Object, e As EventArgs) Handles m_TextBox.TextChanged
-        If m_bFormActive AndAlso Not m_bInClosing Then
+        If m_bDroppedDown AndAlso Not m_bInClosing Then
             If (m_TextBox Is Nothing) OrElse (m_TextBox.Text.Length = 0) Then
                 ' Emptying the box closes the list without refocusing it.
                 HideDropDown(False)
@@ -226,7 +226,7 @@ Friend Class SuggestionPopup
 
     End Sub 'm_TextBox_TextChanged
     Private Sub m_TextBox_VisibleChanged(sender As Object, e As EventArgs) Handles m_TextBox.VisibleChanged
-        If m_bFormActive AndAlso Not m_bInClosing Then
+        If m_bDroppedDown AndAlso Not m_bInClosing Then
             If Not m_TextBox.Visible Then
                 HideDropDown(False)
             End If
@@ -242,7 +242,7 @@ Friend Class SuggestionPopup
     Protected Overrides Sub WndProc(ByRef m As Message)
         MyBase.WndProc(m)
 
-        If m_bFormActive Then
+        If m_bDroppedDown Then
             If (m.Msg = WM_NCACTIVATE) Then
                 If (m.WParam.Equals(IntPtr.Zero)) Then
                     NativeMethods.PostMessage(Me.Handle, WM_NCACTIVATE, New IntPtr(1), IntPtr.Zero)
@@ -280,16 +280,16 @@ Friend Class SuggestionPopup
     End Function 'ClientToScreen
     ''' <summary>
     ''' m_bInUpdate stops re-entry, because FillListCore can assign m_TextBox.Text and this method
-    ''' calls Focus, and either can raise events that lead back here. When [when] is True the list
+    ''' calls Focus, and either can raise events that lead back here. When fInOpen is True the list
     ''' is filled even with an empty text box.
     ''' </summary>
-    Private Sub FillList([when] As Boolean, doNotShowDropDownWhenNoItemsFilled As Boolean)
+    Private Sub FillList(fInOpen As Boolean, fNoAppend As Boolean)
 
         If Not m_bInUpdate Then
             m_bInUpdate = True
 
-            If ([when]) OrElse (m_TextBox.Text.Length > 0) Then
-                FillListCore([when], doNotShowDropDownWhenNoItemsFilled)
+            If (fInOpen) OrElse (m_TextBox.Text.Length > 0) Then
+                FillListCore(fInOpen, fNoAppend)
 
                 ' In Append mode no list is shown. FillListCore has already written the completion
                 ' into the box.
@@ -308,7 +308,7 @@ Friend Class SuggestionPopup
 
                     ' Parent handlers are attached only on the first show, so repeated fills do
                     ' not stack them. HideDropDown detaches the same set.
-                    If Not m_bFormActive AndAlso (Not m_TextBox Is Nothing) Then
+                    If Not m_bDroppedDown AndAlso (Not m_TextBox Is Nothing) Then
                         Dim ParentForm = m_TextBox.FindForm
                         If ParentForm IsNot Nothing Then
                             AddHandler ParentForm.LocationChanged, AddressOf ParentForm_LocationChanged
@@ -319,21 +319,21 @@ Friend Class SuggestionPopup
                             End If
                         End If
                         Me.Show(m_TextBox.FindForm)
-                        m_bFormActive = True
+                        m_bDroppedDown = True
                         ' The text box handle gets a property set to 1 while the list is shown.
                         ' HideDropDown and FormClosed remove it.
                         If m_TextBox.IsHandleCreated Then NativeMethods.SetProp(m_TextBox.Handle, ResourceStrings.ReadString(106), New IntPtr(1))
                     End If
 
-                    If m_bFormActive Then
+                    If m_bDroppedDown Then
                         ' Focus goes back to the text box, so typing continues there while the
                         ' list is visible.
                         m_TextBox.Focus()
                     End If
-                ElseIf (m_bFormActive) Then
+                ElseIf (m_bDroppedDown) Then
                     HideDropDown(True)
                 End If
-            ElseIf (m_bFormActive) Then
+            ElseIf (m_bDroppedDown) Then
                 HideDropDown(True)
             End If
 
@@ -341,7 +341,7 @@ Friend Class SuggestionPopup
         End If
 
     End Sub 'FillList
-    Private Sub FillListCore(fInOpen As Boolean, doNotShowDropDownWhenNoItemsFilled As Boolean)
+    Private Sub FillListCore(fInOpen As Boolean, fNoAppend As Boolean)
 
         If IsAutoCompleteCompatible(m_TextBox) Then
             m_List.Clear()
@@ -371,7 +371,7 @@ Friend Class SuggestionPopup
             ' SelectionStart is 4 and SelectionLength is 6, so the next keystroke overwrites the
             ' tail. It is skipped after Back, Cancel or Delete, so a deletion is not filled
             ' straight back in.
-            If Not fInOpen AndAlso m_List.Count > 0 AndAlso (m_TextBox.AutoCompleteMode = AutoCompleteMode.Append OrElse m_TextBox.AutoCompleteMode = AutoCompleteMode.SuggestAppend) AndAlso Not doNotShowDropDownWhenNoItemsFilled Then
+            If Not fInOpen AndAlso m_List.Count > 0 AndAlso (m_TextBox.AutoCompleteMode = AutoCompleteMode.Append OrElse m_TextBox.AutoCompleteMode = AutoCompleteMode.SuggestAppend) AndAlso Not fNoAppend Then
                 Dim iLength As Integer = m_TextBox.Text.Length
                 m_TextBox.Text = GetValueFromList(m_List.Item(0))
                 m_TextBox.SelectionStart = iLength
@@ -386,19 +386,19 @@ Friend Class SuggestionPopup
     ''' </summary>
     Private Sub AddToList(source As AutoCompleteSource, sUpperCaseFilter As String)
         Try
-            Dim sRegValue As String
+            Dim sSystemFolder As String
             Select Case source
                 Case AutoCompleteSource.FileSystem
                     If String.IsNullOrEmpty(sUpperCaseFilter) Then
-                        sRegValue = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
+                        sSystemFolder = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
                         ' Left(…, 3) keeps the root of the system folder's drive, such as "C:\",
                         ' so an empty filter lists the top level of that drive.
-                        m_List.AddRange(System.IO.Directory.GetFileSystemEntries(Strings.Left(sRegValue, 3)))
+                        m_List.AddRange(System.IO.Directory.GetFileSystemEntries(Strings.Left(sSystemFolder, 3)))
                     Else
                         ' The box text is split into folder and name, for example "C:\Win" into
                         ' "C:\" and "Win". Matches come back from that folder and are then
                         ' filtered again against the full upper-cased text.
-                        If IsPathSpeedSearch(m_TextBox.Text) Then
+                        If IsPath(m_TextBox.Text) Then
                             Dim path As String = System.IO.Path.GetDirectoryName(m_TextBox.Text)
                             Dim Mask As String = System.IO.Path.GetFileName(m_TextBox.Text)
                             Dim Files() As String = System.IO.Directory.GetFileSystemEntries(path, Mask & ResourceStrings.ReadString(129))
@@ -411,11 +411,11 @@ Friend Class SuggestionPopup
 
                 Case AutoCompleteSource.FileSystemDirectories
                     If String.IsNullOrEmpty(sUpperCaseFilter) Then
-                        sRegValue = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
+                        sSystemFolder = System.Environment.GetFolderPath(Environment.SpecialFolder.System)
 
-                        m_List.AddRange(System.IO.Directory.GetDirectories(Strings.Left(sRegValue, 3)))
+                        m_List.AddRange(System.IO.Directory.GetDirectories(Strings.Left(sSystemFolder, 3)))
                     Else
-                        If IsPathSpeedSearch(m_TextBox.Text) Then
+                        If IsPath(m_TextBox.Text) Then
                             Dim path As String = System.IO.Path.GetDirectoryName(m_TextBox.Text)
                             Dim Mask As String = System.IO.Path.GetFileName(m_TextBox.Text)
                             Dim Files() As String = System.IO.Directory.GetDirectories(path, Mask & ResourceStrings.ReadString(129))
@@ -464,7 +464,7 @@ Friend Class SuggestionPopup
     ''' never tried. The letter is read from m_TextBox.Text rather than from the parameter, so both
     ''' must hold the same text.
     ''' </summary>
-    Private Function IsPathSpeedSearch(ValueFromBox As String) As Boolean
+    Private Function IsPath(ValueFromBox As String) As Boolean
         ' Test if the value in the Textbox is a string that is likely to be a UNC or WebDAV location.
         If (ValueFromBox.Length >= 3) Then
             ' "\\Server\Share" or "D:\Something".
@@ -476,7 +476,7 @@ Friend Class SuggestionPopup
                         Return False
                     End If
 
-                    Dim drives() As String = GetLogicalDrivesKB()
+                    Dim drives() As String = GetLogicalDriveLetters()
                     Return GetDriveLetterIndex(drives, ucThisChar) <> -1
                 End If
             End If
@@ -492,8 +492,8 @@ Friend Class SuggestionPopup
     End Function
 
     Private Function GetRegistryValues(key As String) As String()
-        Dim valueNames As String() = FindInRegistry(key)
-        ' FindInRegistry returns an empty array on a missing key or an error. Bounds of -1 then
+        Dim valueNames As String() = GetRegistryValueNames(key)
+        ' GetRegistryValueNames returns an empty array on a missing key or an error. Bounds of -1 then
         ' give a zero-length result.
         Dim values(valueNames.Length - 1) As String
         For ii As Integer = 0 To valueNames.Length - 1
@@ -531,12 +531,12 @@ Friend Class SuggestionPopup
         Return sValue
     End Function 'GetRegistryValue
 
-    Private Function FindInRegistry(KeyPath As String) As String()
+    Private Function GetRegistryValueNames(KeyPath As String) As String()
 
         Dim HKCU As Microsoft.Win32.RegistryKey = Nothing
         Dim keyPathway As Microsoft.Win32.RegistryKey = Nothing
         Dim sEnumeratedValues As String() = {}
-        FindInRegistry = sEnumeratedValues
+        GetRegistryValueNames = sEnumeratedValues
         Try
             HKCU = Microsoft.Win32.Registry.CurrentUser
             keyPathway = HKCU.OpenSubKey(KeyPath, False)
@@ -562,19 +562,19 @@ Friend Class SuggestionPopup
     ''' Each set bit n of the mask stands for the drive letter Chr(Asc("A") + n). Example: mask 12
     ''' (binary 1100) gives C and D.
     ''' </summary>
-    Private Function GetLogicalDrivesKB() As String()
-        Dim Array(-1) As String
-        Dim DriveNumDec As Integer = GetLogicalDrives()
+    Private Function GetLogicalDriveLetters() As String()
+        Dim aLetters(-1) As String
+        Dim iDriveMask As Integer = GetLogicalDrives()
         'Convert drive Number to Drive Letter
         Dim cnt As Integer = -1
         For index As Integer = 0 To 25
-            If ((2 ^ index) And DriveNumDec) = (2 ^ index) Then
+            If ((2 ^ index) And iDriveMask) = (2 ^ index) Then
                 cnt += 1
-                ReDim Preserve Array(cnt)
-                Array(cnt) = Strings.Chr(index + Asc("A"))
+                ReDim Preserve aLetters(cnt)
+                aLetters(cnt) = Strings.Chr(index + Asc("A"))
             End If
         Next
-        Return Array
+        Return aLetters
     End Function
 
     ''' <summary>
@@ -705,10 +705,10 @@ Friend Class SuggestionPopup
         ' events that call back here.
         If Not m_bInHideDropDown Then
             m_bInHideDropDown = True
-            If m_bFormActive Then
-                ' m_bFormActive is cleared before Hide, so handlers raised by hiding find the list
+            If m_bDroppedDown Then
+                ' m_bDroppedDown is cleared before Hide, so handlers raised by hiding find the list
                 ' already inactive and return.
-                m_bFormActive = False
+                m_bDroppedDown = False
                 Hide()
 
                 If Not m_TextBox Is Nothing Then
@@ -785,7 +785,7 @@ Friend Class SuggestionPopup
                     ' Ignore.
 
                 Case Else
-                    If m_bFormActive Then
+                    If m_bDroppedDown Then
                         If Not e.Alt AndAlso Not e.Control AndAlso Not e.Shift Then
                             If e.KeyCode = Keys.Escape Then
 
@@ -819,8 +819,8 @@ Friend Class SuggestionPopup
                     If m_TextBox.Text.Length > 0 Then
                         ' Deleting keys pass True, which turns off inline completion for this
                         ' fill.
-                        Dim fClosing As Boolean = (pKey = Keys.Back OrElse pKey = Keys.Cancel OrElse pKey = Keys.Delete)
-                        FillList(False, fClosing)
+                        Dim fNoAppend As Boolean = (pKey = Keys.Back OrElse pKey = Keys.Cancel OrElse pKey = Keys.Delete)
+                        FillList(False, fNoAppend)
                     End If
                 End If
 
@@ -829,16 +829,16 @@ Friend Class SuggestionPopup
 
     End Sub 'ProcessDataOwner
     Private Sub m_TextBox_FontChanged(sender As Object, e As EventArgs) Handles m_TextBox.FontChanged
-        If m_bFormActive AndAlso Not m_bInClosing Then
+        If m_bDroppedDown AndAlso Not m_bInClosing Then
             HideDropDown(True)
         End If
 
     End Sub 'm_TextBox_FontChanged
     Private Sub ParentForm_LocationChanged(sender As Object, e As EventArgs)
-        If m_bFormActive AndAlso Not m_bInClosing Then HideDropDown(True)
+        If m_bDroppedDown AndAlso Not m_bInClosing Then HideDropDown(True)
     End Sub 'ParentForm_LocationChanged
     Private Sub ParentForm_SizeChanged(sender As Object, e As EventArgs)
-        If m_bFormActive AndAlso Not m_bInClosing Then HideDropDown(True)
+        If m_bDroppedDown AndAlso Not m_bInClosing Then HideDropDown(True)
     End Sub 'ParentForm_SizeChanged
 
     Private Sub DropDown_Disposed(sender As Object, e As EventArgs) Handles Me.Disposed
