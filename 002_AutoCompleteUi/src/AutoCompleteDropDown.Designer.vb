@@ -34,7 +34,7 @@ Partial Friend Class AutoCompleteDropDown
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.None
         Me.MaximizeBox = False
         Me.MinimizeBox = False
-        Me.Name = "OF075EF7DCEA58F1011A1D4A821584596"
+        Me.Name = "AutoCompleteDropDown"
         Me.ShowInTaskbar = False
         Me.SizeGripStyle = System.Windows.Forms.SizeGripStyle.Hide
         Me.StartPosition = System.Windows.Forms.FormStartPosition.Manual

@@ -23,7 +23,7 @@ Friend Class AutoCompleteDropDown
     ''' <summary>
     ''' Nothing means there is no saved text to restore.
     ''' </summary>
-    Private m_TextBoxTextChanged As String = Nothing
+    Private m_SavedText As String = Nothing
 
     ''' <summary>
     '''  Retrieves a bit mask representing the currently available disk drives.
@@ -263,16 +263,16 @@ Friend Class AutoCompleteDropDown
         Return result
     End Function
 
-    Private Sub AutoResizeDropDown(ByVal showText As Boolean, ByVal selectItem As Boolean)
+    Private Sub AutoResizeDropDown(ByVal showAll As Boolean, ByVal noAppend As Boolean)
         ' Guards against re-entry: setting the text box Text below raises TextChanged and key
         ' handling that could call back in here.
         If Not Me.IsSettingText Then
             Me.IsSettingText = True
 
-            If showText OrElse Me.m_TextBox.Text.Length > 0 Then
+            If showAll OrElse Me.m_TextBox.Text.Length > 0 Then
 
                 ' Find items matching the criteria...
-                GetMatchingItems(showText, selectItem)
+                GetMatchingItems(showAll, noAppend)
 
                 ' Check if the list contains any matching items to show.
                 If TextBoxAutoCompleteList.Count > 0 AndAlso Me.m_TextBox.AutoCompleteMode <> AutoCompleteMode.Append Then
@@ -335,36 +335,36 @@ Friend Class AutoCompleteDropDown
             Me.IsSettingText = False
         End If
     End Sub
-    Private Sub GetMatchingItems(ByVal showText As Boolean, ByVal selectItem As Boolean)
+    Private Sub GetMatchingItems(ByVal showAll As Boolean, ByVal noAppend As Boolean)
         If IsDropDownEnabled(Me.m_TextBox) Then
             Me.TextBoxAutoCompleteList.Clear()
-            Dim comboBoxAutoCompleteSource As AutoCompleteSource = Me.m_TextBox.AutoCompleteSource
-            ' With showText the search text is empty, and every item matches because any string
+            Dim source As AutoCompleteSource = Me.m_TextBox.AutoCompleteSource
+            ' With showAll the search text is empty, and every item matches because any string
             ' starts with "". Otherwise the text is upper-cased once here, and IsMatch relies on
             ' that.
-            Dim strSearchText As String = If(showText, String.Empty, Me.m_TextBox.Text.ToUpperInvariant())
+            Dim strSearchText As String = If(showAll, String.Empty, Me.m_TextBox.Text.ToUpperInvariant())
 
-            If comboBoxAutoCompleteSource = AutoCompleteSource.AllSystemSources Then
+            If source = AutoCompleteSource.AllSystemSources Then
                 GetMatchingSystemItems(AutoCompleteSource.FileSystem, strSearchText)
                 GetMatchingSystemItems(AutoCompleteSource.HistoryList, strSearchText)
                 GetMatchingSystemItems(AutoCompleteSource.RecentlyUsedList, strSearchText)
-            ElseIf comboBoxAutoCompleteSource = AutoCompleteSource.AllUrl Then
+            ElseIf source = AutoCompleteSource.AllUrl Then
                 GetMatchingSystemItems(AutoCompleteSource.HistoryList, strSearchText)
                 GetMatchingSystemItems(AutoCompleteSource.RecentlyUsedList, strSearchText)
             Else
-                GetMatchingSystemItems(comboBoxAutoCompleteSource, strSearchText)
+                GetMatchingSystemItems(source, strSearchText)
             End If
 
             ' Sorting happens after all sources are gathered, so entries from different sources
             ' are interleaved alphabetically.
             TextBoxAutoCompleteList.Sort()
 
-            If (Not showText) Then
+            If (Not showAll) Then
                 If TextBoxAutoCompleteList.Count > 0 Then
                     If (Me.m_TextBox.AutoCompleteMode = AutoCompleteMode.Append OrElse Me.m_TextBox.AutoCompleteMode = AutoCompleteMode.SuggestAppend) Then
-                        ' selectItem is True after Backspace, Delete or Cancel, and for Alt+Down.
+                        ' noAppend is True after Backspace, Delete or Cancel, and for Alt+Down.
                         ' No text is appended then, so a deleted suffix is not put straight back.
-                        If (Not selectItem) Then
+                        If (Not noAppend) Then
                             ' Fill the content with the first potential and
                             ' Select the added characters.
                             Dim startPos As Integer = Me.m_TextBox.Text.Length
@@ -464,9 +464,9 @@ Friend Class AutoCompleteDropDown
     ''' Matching is a case-insensitive prefix test. searchText must already be upper-case.
     ''' </summary>
     Private Function IsMatch(ByVal itemText As String, ByVal searchText As String) As Boolean
-        Dim coin As String = itemText.ToUpperInvariant()
+        Dim upperText As String = itemText.ToUpperInvariant()
 
-        Return coin.StartsWith(searchText)
+        Return upperText.StartsWith(searchText)
     End Function
     ''' <summary>
     ''' A path must start with a letter, a colon and a backslash, and the letter must be a drive
@@ -498,7 +498,7 @@ Friend Class AutoCompleteDropDown
     ''' comes back as an empty string. A missing key gives an empty array.
     ''' </summary>
     Private Function GetRegistryEntries(ByVal subKey As String) As String()
-        Dim valueNames As String() = GetRegistryValues(subKey)
+        Dim valueNames As String() = GetRegistryValueNames(subKey)
         Dim result(valueNames.Length - 1) As String
         For index As Integer = 0 To valueNames.Length - 1
             result(index) = GetRegistryValue(subKey, valueNames(index))
@@ -536,7 +536,7 @@ Friend Class AutoCompleteDropDown
 
         Return result
     End Function
-    Private Function GetRegistryValues(ByVal subKey As String) As String()
+    Private Function GetRegistryValueNames(ByVal subKey As String) As String()
         Dim currentUser As Microsoft.Win32.RegistryKey = Nothing  ' Read-only
         Dim openedKey As Microsoft.Win32.RegistryKey = Nothing
 
@@ -566,7 +566,7 @@ Friend Class AutoCompleteDropDown
     End Function
 
     Private Function GetRootDrives() As String()
-        Dim mask As Integer = -1
+        Dim count As Integer = -1
         Dim result As String() = New String() {}
         Dim bitMask As Integer = GetLogicalDrives()
 
@@ -574,9 +574,9 @@ Friend Class AutoCompleteDropDown
         ' {"C", "D"}.
         For i As Integer = 0 To 25
             If (2 ^ i And bitMask) = 2 ^ i Then
-                mask += 1
-                ReDim Preserve result(mask)
-                result(mask) = Chr(65 + i)
+                count += 1
+                ReDim Preserve result(count)
+                result(count) = Chr(65 + i)
             End If
         Next i
 
@@ -645,7 +645,7 @@ Friend Class AutoCompleteDropDown
         ' The list goes below the text box when there is more room below than above it, or when
         ' at least three rows fit below. Otherwise it goes above, with its height cut at the
         ' screen top.
-        If screenRect.Bottom - boundsCalc.Bottom > boundsCalc.Top - screenRect.Top OrElse dropHeight >= CalcBorderedHeight(3) Then
+        If screenRect.Bottom - boundsCalc.Bottom > boundsCalc.Top - screenRect.Top OrElse dropHeight >= CalcItemsHeight(MinVisibleItems) Then
             ' show drop down BELOW text box (this is default)
             Me.Top = boundsCalc.Top + boundsCalc.Height
             Me.Height = dropHeight
@@ -663,7 +663,7 @@ Friend Class AutoCompleteDropDown
         ' At most MaxVisibleItems rows are shown, plus two borders. For example, 20 items of
         ' height 13 with a 1-pixel border give 15 * 13 + 2 = 197. The height is then cut so the
         ' list stays on screen.
-        Dim dropHeight As Integer = CalcBorderedHeight(Math.Min(MaxVisibleItems, Suggestions.Items.Count))
+        Dim dropHeight As Integer = CalcItemsHeight(Math.Min(MaxVisibleItems, Suggestions.Items.Count))
         dropHeight += GetBorderSize().Height * 2
         ' check if there's enough space below/above and adjust
         If bBelow Then
@@ -693,11 +693,11 @@ Friend Class AutoCompleteDropDown
             Next
         End Using
 
-        Dim parentComboBoxWidth As Integer = m_TextBox.Width
+        Dim textBoxWidth As Integer = m_TextBox.Width
 
         ' set to parent text box width if lower than the minimal width
-        If wd < parentComboBoxWidth Then
-            wd = parentComboBoxWidth
+        If wd < textBoxWidth Then
+            wd = textBoxWidth
         End If
 
         Dim maxWidth As Integer = screenRect.Right - 3
@@ -712,10 +712,10 @@ Friend Class AutoCompleteDropDown
         Return SystemInformation.BorderSize
     End Function
 
-    Private Function CalcBorderedHeight(ByVal itemCount As Integer) As Integer
+    Private Function CalcItemsHeight(ByVal itemCount As Integer) As Integer
         Return Suggestions.ItemHeight * itemCount
     End Function
-    Private Sub CloseUp(ByVal selectText As Boolean)
+    Private Sub CloseUp(ByVal refocus As Boolean)
         ' Guards against re-entry: Hide and Focus can raise LostFocus or size events whose
         ' handlers call CloseUp again.
         If Not Me.m_IsChangingVisibility Then
@@ -745,7 +745,7 @@ Friend Class AutoCompleteDropDown
                     End If
                 End If
 
-                If selectText Then
+                If refocus Then
                     ' Focus is handed back only when the text box can take input.
                     If (Not Me.m_TextBox Is Nothing) AndAlso Me.m_TextBox.IsHandleCreated AndAlso Me.m_TextBox.Visible AndAlso Me.m_TextBox.Enabled AndAlso Not Me.m_TextBox.ReadOnly Then
                         Me.m_TextBox.Focus()
@@ -816,20 +816,20 @@ Friend Class AutoCompleteDropDown
                 ' Filtering needs the text box to take focus and to hold some text. Empty text
                 ' never opens the list.
                 If Me.m_TextBox.Focus() AndAlso Me.m_TextBox.Text.Length > 0 Then
-                    Dim selectItem As Boolean
+                    Dim noAppend As Boolean
 
                     Select Case keyCode
                         Case Keys.Back, Keys.Cancel, Keys.Delete
 
-                            selectItem = True
+                            noAppend = True
                             Exit Select
                         Case Else
 
-                            selectItem = False
+                            noAppend = False
                             Exit Select
                     End Select
 
-                    AutoResizeDropDown(False, selectItem)
+                    AutoResizeDropDown(False, noAppend)
                 End If
                 Exit Select
         End Select
@@ -861,15 +861,15 @@ Friend Class AutoCompleteDropDown
         If Not Me.m_TextBox Is Nothing Then
             ' The text is saved when the handle is destroyed and restored when the handle is
             ' created again, so the text survives a re-creation of the handle.
-            Me.m_TextBoxTextChanged = Me.m_TextBox.Text
+            Me.m_SavedText = Me.m_TextBox.Text
         End If
     End Sub
 
     Private Sub m_TextBox_HandleCreated(ByVal sender As Object, ByVal e As EventArgs) Handles m_TextBox.HandleCreated
         If Not Me.m_TextBox Is Nothing Then
-            If (Not Me.m_TextBoxTextChanged Is Nothing) Then
-                Me.m_TextBox.Text = Me.m_TextBoxTextChanged
-                Me.m_TextBoxTextChanged = Nothing
+            If (Not Me.m_SavedText Is Nothing) Then
+                Me.m_TextBox.Text = Me.m_SavedText
+                Me.m_SavedText = Nothing
             End If
         End If
     End Sub
