@@ -164,7 +164,7 @@ Friend Class AutoCompleteDropDown
                         If Me.m_TextBox.Focus() Then
                             e.Handled = True
                             e.SuppressKeyPress = False
-                            Me.AutoResizeDropDown(True, True)
+                            Me.FillDropDown(True, True)
                         End If
                         Exit Select
                 End Select
@@ -263,7 +263,7 @@ Friend Class AutoCompleteDropDown
         Return result
     End Function
 
-    Private Sub AutoResizeDropDown(ByVal showAll As Boolean, ByVal noAppend As Boolean)
+    Private Sub FillDropDown(ByVal showAll As Boolean, ByVal noAppend As Boolean)
         ' Guards against re-entry: setting the text box Text below raises TextChanged and key
         ' handling that could call back in here.
         If Not Me.IsSettingText Then
@@ -829,7 +829,7 @@ Friend Class AutoCompleteDropDown
                             Exit Select
                     End Select
 
-                    AutoResizeDropDown(False, noAppend)
+                    FillDropDown(False, noAppend)
                 End If
                 Exit Select
         End Select

@@ -296,12 +296,12 @@ Partial Public Class NetResize
 	''' <summary>
 	''' Get an AnchorInfo object associated to a Control.
 	''' </summary>
-	''' <param name="oControlToAdd">Control to use.</param>
+	''' <param name="oControl">Control to use.</param>
 	''' <returns>Associated AnchorInfo object.</returns>
-	Private Function FindSettings(oControlToAdd As Control) As AnchorInfo
+	Private Function FindSettings(oControl As Control) As AnchorInfo
 
-		If _controlAnchors.ContainsKey(oControlToAdd) Then
-			Return _controlAnchors(oControlToAdd)
+		If _controlAnchors.ContainsKey(oControl) Then
+			Return _controlAnchors(oControl)
 		Else
 			Return Nothing
 		End If
@@ -310,15 +310,15 @@ Partial Public Class NetResize
 	''' <summary>
 	''' Check if a Control contains child Controls.
 	''' </summary>
-	''' <param name="oControlToAdd">Control to use.</param>
+	''' <param name="oControl">Control to use.</param>
 	''' <returns>Returns True if the control has child controls.</returns>
-	Private Function HasResizableChildren(oControlToAdd As Control) As Boolean
+	Private Function HasResizableChildren(oControl As Control) As Boolean
 
 		' When resizing is not enabled for the control, its children are reported as absent even
 		' if it has some.
-		If GetResizeChildren(oControlToAdd) Then
-			Return (oControlToAdd.Controls IsNot Nothing AndAlso
-			oControlToAdd.Controls.Count > 0)
+		If GetResizeChildren(oControl) Then
+			Return (oControl.Controls IsNot Nothing AndAlso
+			oControl.Controls.Count > 0)
 		Else
 			Return False
 		End If
@@ -637,11 +637,11 @@ Partial Public Class NetResize
 			If m_ParentForm IsNot Nothing Then
 				' The assembly file name and the form name together form the storage key, so each
 				' form keeps its own zoom value.
-				Dim sCompany As String = Path.GetFileNameWithoutExtension(System.Reflection.Assembly.GetAssembly(m_ParentForm.GetType).Location)
-				Dim sTitle As String = m_ParentForm.Name
-				If sCompany.Length > 0 AndAlso sTitle.Length > 0 Then
+				Dim sAppName As String = Path.GetFileNameWithoutExtension(System.Reflection.Assembly.GetAssembly(m_ParentForm.GetType).Location)
+				Dim sSectionName As String = m_ParentForm.Name
+				If sAppName.Length > 0 AndAlso sSectionName.Length > 0 Then
 					' Val returns 0 for text that is not numeric.
-					FontScalePercent = CInt(Val(GetSetting(sCompany, sTitle, ResourceStrings.ReadString(1318), ResourceStrings.ReadString(1365))))
+					FontScalePercent = CInt(Val(GetSetting(sAppName, sSectionName, ResourceStrings.ReadString(1318), ResourceStrings.ReadString(1365))))
 				End If
 			End If
 		End If
@@ -656,12 +656,12 @@ Partial Public Class NetResize
 		If _fontScaleSaveRestore Then
 			If m_ParentForm IsNot Nothing Then
 				With m_ParentForm
-					Dim sCompany As String = Path.GetFileNameWithoutExtension(System.Reflection.Assembly.GetAssembly(m_ParentForm.GetType).Location)
-					Dim sTitle As String = m_ParentForm.Name
-					If sCompany.Length > 0 AndAlso sTitle.Length > 0 Then
+					Dim sAppName As String = Path.GetFileNameWithoutExtension(System.Reflection.Assembly.GetAssembly(m_ParentForm.GetType).Location)
+					Dim sSectionName As String = m_ParentForm.Name
+					If sAppName.Length > 0 AndAlso sSectionName.Length > 0 Then
 						' SaveSetting writes under the current user's Visual Basic program
 						' settings in the registry, the same place GetSetting reads from.
-						SaveSetting(sCompany, sTitle, ResourceStrings.ReadString(1318), _fontScalePercent.ToString)
+						SaveSetting(sAppName, sSectionName, ResourceStrings.ReadString(1318), _fontScalePercent.ToString)
 					End If
 				End With
 			End If

@@ -79,15 +79,15 @@ Partial Public Class NetResize
     End Sub
     Private Sub ResizeForm(ByVal bResetParams As Boolean)
         'Resize form and its controls and fonts
-        Dim bSkipLayout As Boolean = False
-        Dim bUseDoubleBuffer As Boolean = False
+        Dim bLayoutSuspended As Boolean = False
+        Dim bHoldPainting As Boolean = False
         If canResizeForm() Then
             ' A minimized window has an empty client area, which would give ratios of zero and
             ' shrink every control.
             If m_ParentForm.WindowState <> FormWindowState.Minimized AndAlso Not DesignMode Then
                 Try
                     'Disable painting during resize only if the form is loaded, has a handle and is visible
-                    bUseDoubleBuffer = (_resizeMode = ResizeModeEnum.rmAdvanced OrElse _resizeMode = ResizeModeEnum.rmExtended) AndAlso _formLoaded AndAlso _
+                    bHoldPainting = (_resizeMode = ResizeModeEnum.rmAdvanced OrElse _resizeMode = ResizeModeEnum.rmExtended) AndAlso _formLoaded AndAlso _
                                        Not m_ParentForm.InvokeRequired AndAlso m_ParentForm.IsHandleCreated AndAlso m_ParentForm.Visible
                     'Get original form size on first resize
                     If _originalClientArea.IsEmpty Then
@@ -100,13 +100,13 @@ Partial Public Class NetResize
                             If Not m_ParentForm.Location.IsEmpty Then _originalClientArea.Height -= SystemInformation.CaptionHeight - SystemInformation.BorderSize.Height
                         End If
                     End If
-                    Dim bResizeVisible As Boolean = (_resizeMode = ResizeModeEnum.rmExtended) AndAlso m_ParentForm.Visible
+                    Dim bCollectHosts As Boolean = (_resizeMode = ResizeModeEnum.rmExtended) AndAlso m_ParentForm.Visible
                     'Get current form client area
-                    Dim rSizeFromCaption As Rectangle = GetClientArea(m_ParentForm, m_ParentForm.ClientRectangle, bResizeVisible)
+                    Dim rClientArea As Rectangle = GetClientArea(m_ParentForm, m_ParentForm.ClientRectangle, bCollectHosts)
                     'Verify that the resize will be necessary, check is on client area of the form
-                    _heightScale = CSng(If(_originalClientArea.Height <> 0, rSizeFromCaption.Height / _originalClientArea.Height, 0))
-                    _widthScale = CSng(If(_originalClientArea.Width <> 0, rSizeFromCaption.Width / _originalClientArea.Width, 0))
-                    ' The smaller of the two ratios (1.1 in the example) is what CurrentRatioFont
+                    _heightScale = CSng(If(_originalClientArea.Height <> 0, rClientArea.Height / _originalClientArea.Height, 0))
+                    _widthScale = CSng(If(_originalClientArea.Width <> 0, rClientArea.Width / _originalClientArea.Width, 0))
+                    ' The smaller of the two ratios is what CurrentRatioFont
                     ' returns, so text never grows past the tighter dimension.
                     _fontScale = Math.Min(_heightScale, _widthScale)
 
@@ -121,11 +121,11 @@ Partial Public Class NetResize
                             'Raise event if exists handler
                             RaiseEvent BeforeFormResize(Me, EventArgs.Empty)
                             'Suspend layout to resize controls and child controls
-                            m_ParentForm.SuspendLayout() : bSkipLayout = True
+                            m_ParentForm.SuspendLayout() : bLayoutSuspended = True
 
                             'Disable painting to reduce flickering only if form is visible
                             'Drawing offscreen avoids visual artifacts seen when controls are resized (particularly in the primary dimension).
-                            If bUseDoubleBuffer Then Call NativeMethods.SendMessage(m_ParentForm.Handle, 11, IntPtr.Zero, IntPtr.Zero)
+                            If bHoldPainting Then Call NativeMethods.SendMessage(m_ParentForm.Handle, 11, IntPtr.Zero, IntPtr.Zero)
 
                             'Resize all rootchild controls
                             'Raise an event before resizing the form ands its controls to (possibly) perform
@@ -135,7 +135,7 @@ Partial Public Class NetResize
                             If Not (m_ParentForm.Controls Is Nothing) Then
                                 If m_ParentForm.Controls.Count > 0 Then
                                     ResizeControlTree(m_ParentForm, _heightScale, _widthScale, _fontScale, _
-                                                    _originalClientArea, rSizeFromCaption, False, False)
+                                                    _originalClientArea, rClientArea, False, False)
                                 End If
                             End If
                         End If
@@ -143,33 +143,33 @@ Partial Public Class NetResize
                         _lastWidthScale = _widthScale
                         _lastFontScale = _fontScale
 
-                        If bSkipLayout Then
+                        If bLayoutSuspended Then
                             'Raise event if exists handler
                             RaiseEvent AfterFormResizing(Me, EventArgs.Empty)
                             m_ParentForm.ResumeLayout(False)
 
                             'Resume painting
-                            If bUseDoubleBuffer Then
+                            If bHoldPainting Then
                                 Dim hWnd As IntPtr = m_ParentForm.Handle
                                 Call NativeMethods.SendMessage(hWnd, 11, New IntPtr(1), IntPtr.Zero)
                                 Call NativeMethods.RedrawWindow(hWnd)
                                 ' Controls collected during an extended pass get their composited
                                 ' style reset once and the list is emptied, so no control is
                                 ' processed twice.
-                                If bResizeVisible Then
+                                If bCollectHosts Then
                                     For Each oControl As Control In _compositedHosts
                                         Call SetCompositedStyle(oControl, False, False, True)
                                     Next
                                     _compositedHosts.Clear()
                                 End If
                             End If
-                            bSkipLayout = False
+                            bLayoutSuspended = False
 
                             'Raise event if exists handler
                             RaiseEvent AfterFormResize(Me, EventArgs.Empty)
                         End If
                         'When ratios did not change the stored visible controls are still updated
-                    ElseIf bResizeVisible Then
+                    ElseIf bCollectHosts Then
                         For Each oControl As Control In _compositedHosts
                             Call SetCompositedStyle(oControl, False, False, True)
                         Next
@@ -177,14 +177,14 @@ Partial Public Class NetResize
                     End If
                 Finally
                     If Not m_ParentForm Is Nothing Then
-                        If bSkipLayout Then
-                            If bUseDoubleBuffer Then
+                        If bLayoutSuspended Then
+                            If bHoldPainting Then
                                 Dim hWnd As IntPtr = m_ParentForm.Handle
                                 Call NativeMethods.SendMessage(hWnd, 11, New IntPtr(1), IntPtr.Zero)
                                 Call NativeMethods.RedrawWindow(hWnd)
                             End If
                             m_ParentForm.ResumeLayout()
-                            bSkipLayout = False
+                            bLayoutSuspended = False
                             'Raise event if exists handler
                             RaiseEvent AfterFormResize(Me, EventArgs.Empty)
                         End If
